@@ -414,7 +414,7 @@ Partial Public Class CButton
                         list = LoadCache()
                         ' Assigning through the property sends the list through SetCache, which
                         ' sorts it by price.
-                        Cache = list
+                        CButton.Cache = list
                     End If
                 End SyncLock
             End If

@@ -20,7 +20,7 @@ Public Class CCustomerList
 		' An empty search returns this list itself, not a copy.
 		If String.IsNullOrEmpty(nameOrId) Then Return list
 		Dim newList As New CCustomerList
-		For Each Item In list
+		For Each Item As CCustomer In list
 			If Match(nameOrId, Item) Then newList.Add(Item)
 		Next
 		Return newList
@@ -202,12 +202,12 @@ Public Class CCustomerList
 		dataSrc.BulkDelete(Me)
 	End Sub
 	Public Sub SaveAll(ByVal txOrNull As IDbTransaction)
-		For Each item In Me
+		For Each item As CCustomer In Me
 			item.Save(txOrNull)
 		Next
 	End Sub
 	Public Sub DeleteAll(ByVal txOrNull As IDbTransaction)
-		For Each item In Me
+		For Each item As CCustomer In Me
 			item.Delete(txOrNull)
 		Next
 	End Sub
@@ -235,7 +235,7 @@ Public Class CCustomerList
 		Get
 			If m_ids Is Nothing Then
 				Dim idList As New List(Of Integer)(Me.Count)
-				For Each item In Me
+				For Each item As CCustomer In Me
 					idList.Add(item.CustomerId)
 				Next
 				m_ids = idList
@@ -278,13 +278,13 @@ Public Class CCustomerList
 		MyBase.Remove(item)
 	End Sub
 
-	Public Sub Add(ByVal itemsToAdd As System.Collections.Generic.IList(Of CCustomer))
-		For Each item In itemsToAdd
+	Public Shadows Sub Add(ByVal itemsToAdd As System.Collections.Generic.IList(Of CCustomer))
+		For Each item As CCustomer In itemsToAdd
 			Me.Add(item)
 		Next
 	End Sub
-	Public Sub Remove(ByVal itemsToRemove As System.Collections.Generic.IList(Of CCustomer))
-		For Each item In itemsToRemove
+	Public Shadows Sub Remove(ByVal itemsToRemove As System.Collections.Generic.IList(Of CCustomer))
+		For Each item As CCustomer In itemsToRemove
 			Me.Remove(item)
 		Next
 	End Sub
@@ -310,7 +310,7 @@ Public Class CCustomerList
 				If _index.Count = Me.Count Then Return _index
 			End If
 			_index = New Dictionary(Of System.Int32, CCustomer)(Me.Count)
-			For Each item In Me
+			For Each item As CCustomer In Me
 				_index(item.CustomerId) = item
 			Next
 			Return _index
@@ -340,7 +340,7 @@ Public Class CCustomerList
 			If IsNothing(_indexBySendMeNewsletter) Then
 				Dim index As New Dictionary(Of Boolean, CCustomerList)()
 				Dim retval As CCustomerList = Nothing
-				For Each item In Me
+				For Each item As CCustomer In Me
 					If Not index.TryGetValue(item.CustomerSendMeNewsletter, retval) Then
 						retval = new CCustomerList()
 						index(item.CustomerSendMeNewsletter) = retval

@@ -709,90 +709,90 @@ Implements IComparable(Of CEmailTemplate)
 		Return CType(MyBase.SelectByIds(pi, ids), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectAll(ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectAll(ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectAll(tx), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectWhere(ByVal columnName As String, ByVal columnValue As Object, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectWhere(ByVal columnName As String, ByVal columnValue As Object, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectWhere(columnName, columnValue, tx), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectWhere(ByVal columnName As String, ByVal sign As Framework.ESign, ByVal columnValue As Object, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectWhere(ByVal columnName As String, ByVal sign As Framework.ESign, ByVal columnValue As Object, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectWhere(columnName, sign, columnValue, tx), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectWhere(ByVal criteria As Framework.CCriteria, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectWhere(ByVal criteria As Framework.CCriteria, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectWhere(criteria, tx), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectWhere(ByVal criteria As Framework.CCriteriaList, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectWhere(ByVal criteria As Framework.CCriteriaList, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectWhere(criteria, tx), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectWhere(ByVal criteria As Framework.CCriteriaList, ByVal tableOrJoin As String, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectWhere(ByVal criteria As Framework.CCriteriaList, ByVal tableOrJoin As String, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectWhere(criteria, tableOrJoin, tx), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectWhere(ByVal criteria As Framework.CCriteriaList, ByVal tableOrJoin As String, ByVal orderBy As String, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectWhere(ByVal criteria As Framework.CCriteriaList, ByVal tableOrJoin As String, ByVal orderBy As String, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectWhere(criteria, tableOrJoin, orderBy, tx), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectById(ByVal templateId As Int32, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectById(ByVal templateId As Int32, ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectById(templateId, tx), CEmailTemplateList)
 	End Function
 
-	Friend Overloads Function SelectByIds(ByVal ids As System.Collections.Generic.List(Of Int32), ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
+	Friend Shadows Function SelectByIds(ByVal ids As System.Collections.Generic.List(Of Int32), ByVal tx As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.SelectByIds(ids, tx), CEmailTemplateList)
 	End Function
 #End Region
 
 #Region " MakeList "
 
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.MakeList(storedProcName, txOrNull), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal params() As Object, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal params() As Object, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.MakeList(storedProcName, params, txOrNull), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal params As Framework.CNameValueList, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal params As Framework.CNameValueList, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.MakeList(storedProcName, params, txOrNull), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal params As System.Collections.Generic.List(Of Object), ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal params As System.Collections.Generic.List(Of Object), ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.MakeList(storedProcName, params, txOrNull), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal param1 As Int32, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal param1 As Int32, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.MakeList(storedProcName, param1, txOrNull), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal param1 As String, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal param1 As String, ByVal txOrNull As System.Data.IDbTransaction) As CEmailTemplateList
 		Return CType(MyBase.MakeList(storedProcName, param1, txOrNull), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal ds As System.Data.DataSet) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal ds As System.Data.DataSet) As CEmailTemplateList
 		Return CType(MyBase.MakeList(ds), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal dt As System.Data.DataTable) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal dt As System.Data.DataTable) As CEmailTemplateList
 		Return CType(MyBase.MakeList(dt), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal rows As System.Data.DataRowCollection) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal rows As System.Data.DataRowCollection) As CEmailTemplateList
 		Return CType(MyBase.MakeList(rows), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal dr As System.Data.IDataReader) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal dr As System.Data.IDataReader) As CEmailTemplateList
 		Return CType(MyBase.MakeList(dr), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal drOrDs As Object) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal drOrDs As Object) As CEmailTemplateList
 		Return CType(MyBase.MakeList(drOrDs), CEmailTemplateList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal gzip As Byte()) As CEmailTemplateList
+	Protected Overloads Function MakeList(ByVal gzip As Byte()) As CEmailTemplateList
 		Return CType(MyBase.MakeList(gzip), CEmailTemplateList)
 	End Function
 
@@ -863,7 +863,7 @@ Implements IComparable(Of CEmailTemplate)
 						value = LoadCache()
 						' Goes through the setter so the freshly loaded list is sorted before it
 						' is stored.
-						Cache = value
+						CEmailTemplate.Cache = value
 					End If
 				End SyncLock
 			End If

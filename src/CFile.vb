@@ -356,42 +356,42 @@ Public Class CFile
 		Return DirectCast(MyBase.SelectByIds(ids, tx), CFileList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal txOrNull As IDbTransaction) As CFileList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal txOrNull As IDbTransaction) As CFileList
 		Return DirectCast(MyBase.MakeList(storedProcName, txOrNull), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal params() As Object, ByVal txOrNull As IDbTransaction) As CFileList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal params() As Object, ByVal txOrNull As IDbTransaction) As CFileList
 		Return DirectCast(MyBase.MakeList(storedProcName, params, txOrNull), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal params As CNameValueList, ByVal txOrNull As IDbTransaction) As CFileList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal params As CNameValueList, ByVal txOrNull As IDbTransaction) As CFileList
 		Return DirectCast(MyBase.MakeList(storedProcName, params, txOrNull), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal params As List(Of Object), ByVal txOrNull As IDbTransaction) As CFileList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal params As List(Of Object), ByVal txOrNull As IDbTransaction) As CFileList
 		Return DirectCast(MyBase.MakeList(storedProcName, params, txOrNull), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal param1 As Int32, ByVal txOrNull As IDbTransaction) As CFileList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal param1 As Int32, ByVal txOrNull As IDbTransaction) As CFileList
 		Return DirectCast(MyBase.MakeList(storedProcName, param1, txOrNull), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal storedProcName As String, ByVal param1 As String, ByVal txOrNull As IDbTransaction) As CFileList
+	Protected Overloads Function MakeList(ByVal storedProcName As String, ByVal param1 As String, ByVal txOrNull As IDbTransaction) As CFileList
 		Return DirectCast(MyBase.MakeList(storedProcName, param1, txOrNull), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal ds As DataSet) As CFileList
+	Protected Overloads Function MakeList(ByVal ds As DataSet) As CFileList
 		Return DirectCast(MyBase.MakeList(ds), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal dt As DataTable) As CFileList
+	Protected Overloads Function MakeList(ByVal dt As DataTable) As CFileList
 		Return DirectCast(MyBase.MakeList(dt), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal rows As DataRowCollection) As CFileList
+	Protected Overloads Function MakeList(ByVal rows As DataRowCollection) As CFileList
 		Return DirectCast(MyBase.MakeList(rows), CFileList)
 	End Function
-	Protected Shadows Function MakeList(ByVal dr As IDataReader) As CFileList
+	Protected Overloads Function MakeList(ByVal dr As IDataReader) As CFileList
 		Return DirectCast(MyBase.MakeList(dr), CFileList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal drOrDs As Object) As CFileList
+	Protected Overloads Function MakeList(ByVal drOrDs As Object) As CFileList
 		Return DirectCast(MyBase.MakeList(drOrDs), CFileList)
 	End Function
 
-	Protected Shadows Function MakeList(ByVal gzip() As Byte) As CFileList
+	Protected Overloads Function MakeList(ByVal gzip() As Byte) As CFileList
 		Return DirectCast(MyBase.MakeList(gzip), CFileList)
 	End Function
 
@@ -425,7 +425,7 @@ Public Class CFile
 				value = DirectCast(CCache.Get(CACHE_KEY), CFileList)
 				If IsNothing(value) Then
 					value = LoadCache()
-					Cache = value		' Set
+					CFile.Cache = value		' Set
 				End If
 			End SyncLock
 			Return value

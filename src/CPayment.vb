@@ -248,7 +248,7 @@ Public Class CPayment
         Return SelectWhere(BuildWhere(nameOrId, orderId, customerId, productId), JOIN_ORDER, tx)
     End Function
 
-    Public Function SelectCount(ByVal nameOrId As String, ByVal orderId As Integer, _
+    Public Overloads Function SelectCount(ByVal nameOrId As String, ByVal orderId As Integer, _
                                  ByVal customerId As Integer, ByVal productId As Integer) As Integer
         Return SelectCount(BuildWhere(nameOrId, orderId, customerId, productId), JOIN_ORDER)
     End Function

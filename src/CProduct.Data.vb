@@ -727,7 +727,7 @@ Partial Public Class CProduct
 					ret = CType(CCache.Get(CACHE_KEY), CProductList)
 					If IsNothing(ret) Then
 						ret = LoadCache()
-						Cache = ret
+						CProduct.Cache = ret
 					End If
 				End SyncLock
 			End If

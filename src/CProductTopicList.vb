@@ -30,7 +30,7 @@ Public Class CProductTopicList
                 SyncLock Me
                     If (m_products Is Nothing) Then
                         m_products = New Global.SchemaWelreVo.CProductList(Me.Count)
-                        For Each item In Me
+                        For Each item As CProductTopic In Me
                             If (IsNothing(item.Product)) Then
                                 ' skip nothing
                             Else
@@ -77,7 +77,7 @@ Public Class CProductTopicList
                 SyncLock Me
                     If (m_topics Is Nothing) Then
                         m_topics = New Global.SchemaWelreVo.CTopicList(Me.Count)
-                        For Each item In Me
+                        For Each item As CProductTopic In Me
                             If (IsNothing(item.Topic)) Then
                                 ' skip nothing
                             Else
@@ -183,7 +183,7 @@ Public Class CProductTopicList
     End Function
     Public Shadows Function Clone(ByVal target As Global.Framework.CDataSrc, ByVal txOrNull As IDbTransaction) As CProductTopicList
         Dim clonedList As New CProductTopicList(Me.Count)
-        For Each item In Me
+        For Each item As CProductTopic In Me
             clonedList.Add(item.Clone(target, txOrNull))
         Next
         Return clonedList
@@ -217,7 +217,7 @@ Public Class CProductTopicList
         ' Header row first, then one row per item, with values in the same column order.
         Dim columns() As String = New String() {"PTProductId", "PTTopicId"}
         Framework.CDataSrc.ExportToCsv(columns, sw)
-        For Each item In Me
+        For Each item As CProductTopic In Me
             Dim values() As Object = New Object() {item.PTProductId, item.PTTopicId}
             Framework.CDataSrc.ExportToCsv(values, sw)
         Next
@@ -344,12 +344,12 @@ Public Class CProductTopicList
     ''' Saves item by item with the given transaction rather than in bulk.
     ''' </summary>
     Public Shadows Sub SaveAll(ByVal txOrNull As IDbTransaction)
-        For Each item In Me
+        For Each item As CProductTopic In Me
             item.Save(txOrNull)
         Next
     End Sub
     Public Shadows Sub DeleteAll(ByVal txOrNull As IDbTransaction)
-        For Each item In Me
+        For Each item As CProductTopic In Me
             item.Delete(txOrNull)
         Next
     End Sub
@@ -455,7 +455,7 @@ Public Class CProductTopicList
                 Return _index
             End If
             _index = New Dictionary(Of String, CProductTopic)(Me.Count)
-            For Each item In Me
+            For Each item As CProductTopic In Me
                 _index(CProductTopicList.Key(item.PTProductId, item.PTTopicId)) = item
             Next
             Return _index
@@ -491,7 +491,7 @@ Public Class CProductTopicList
 
                 Dim d As New Dictionary(Of Integer, CProductTopicList)
                 Dim value As CProductTopicList = Nothing
-                For Each item In Me
+                For Each item As CProductTopic In Me
                     If Not d.TryGetValue(item.PTProductId, value) Then
                         value = New CProductTopicList
                         d(item.PTProductId) = value
@@ -526,7 +526,7 @@ Public Class CProductTopicList
 
                 Dim d As New Dictionary(Of Integer, CProductTopicList)
                 Dim value As CProductTopicList = Nothing
-                For Each item In Me
+                For Each item As CProductTopic In Me
                     If Not d.TryGetValue(item.PTTopicId, value) Then
                         value = New CProductTopicList
                         d(item.PTTopicId) = value

@@ -132,7 +132,7 @@ Public Class CSetting
             ' Short label for the admin listing. Each type has its own empty-value text, and a
             ' type not listed here throws, so a new ESettingType needs a case of its own.
             Select Case TypeId
-                Case ESettingType.ShortText
+                Case ESettingType.Text
                     If String.IsNullOrEmpty(SettingString) Then
                         Return "No text!"
                     Else
@@ -152,7 +152,7 @@ Public Class CSetting
                     Else
                         Return SettingString
                     End If
-                Case ESettingType.Product
+                Case ESettingType.ProductId
                     ' SettingInteger holds the product id, and the product is looked up in the
                     ' product cache. An id the cache does not know shows as no product.
                     Dim product = CProduct.Cache.GetById(SettingInteger)
@@ -161,7 +161,7 @@ Public Class CSetting
                     Else
                         Return product.ProductNameAndContents
                     End If
-                Case ESettingType.Number
+                Case ESettingType.Integer
                     ' Int32.MinValue is the same no-value sentinel that InitValues_Auto sets.
                     If Int32.MinValue = SettingInteger Then
                         Return "No number entered!"
@@ -516,7 +516,7 @@ Public Class CSetting
         Return CType(MyBase.SelectWhere(pi, criteria), CSettingList)
     End Function
 
-    Protected Overloads Function SelectWhere(ByVal pi As CPagingInfo, ByVal criteria As CCriteriaList, ByVal tableViewOrJoinExpr As String) As CSettingList
+    Protected Shadows Function SelectWhere(ByVal pi As CPagingInfo, ByVal criteria As CCriteriaList, ByVal tableViewOrJoinExpr As String) As CSettingList
         Return CType(MyBase.SelectWhere(pi, criteria, tableViewOrJoinExpr), CSettingList)
     End Function
 
@@ -667,7 +667,7 @@ Public Class CSetting
                         result = LoadCache()
                         ' This goes through SetCache, so the freshly loaded list is sorted before
                         ' it is stored.
-                        Cache = result
+                        CSetting.Cache = result
 
                     End If
 

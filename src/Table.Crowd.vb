@@ -1164,7 +1164,7 @@ Public Class CCrowdSourcing
 						returnValue = LoadCache()
 						' Goes through the setter and so through SetCache, which sorts the
 						' freshly loaded list before storing it.
-						Cache = returnValue
+						CCrowdSourcing.Cache = returnValue
 					End If
 				End SyncLock
 			End If

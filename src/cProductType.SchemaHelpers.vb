@@ -343,7 +343,7 @@ Partial Public Class CProductType
           If IsNothing(list) Then
             list = LoadCache()
             ' Goes through SetCache, so the loaded list is sorted before it is stored.
-            Cache = list
+            CProductType.Cache = list
           End If
         End SyncLock
       End If
