@@ -81,6 +81,8 @@ Namespace Framework
             Return Execute(sql, tx, build,
                 Function(cmd)
                     Dim ds As New DataSet()
+                    ' Mono's reader marks each column of a two-column key unique on its own.
+                    ds.EnforceConstraints = False
                     Using dr As IDataReader = cmd.ExecuteReader()
                         ds.Load(dr, LoadOption.OverwriteChanges, "Table")
                     End Using
