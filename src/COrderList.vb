@@ -85,7 +85,14 @@ Public Class COrderList
     ''' </summary>
     Private Function Match(ByVal name As String, ByVal obj As COrder) As Boolean
 
-        If Not String.IsNullOrEmpty(name) Then Return False
+        If Not String.IsNullOrEmpty(name) Then
+            Dim id As Integer
+            If Integer.TryParse(name, id) AndAlso obj.OrderId = id Then Return True
+            For Each s As String In New String() {obj.ProductName, obj.CustomerName, obj.CustomerEmail}
+                If Not IsNothing(s) AndAlso s.ToLower.Contains(name) Then Return True
+            Next
+            Return False
+        End If
 
         Return True
 

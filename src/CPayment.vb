@@ -447,7 +447,7 @@ Public Class CPayment
             ' Rows(0) is present.
             Dim dr As DataRow = ds.Tables(0).Rows(0)
 
-            Total = CAdoData.GetInt(dr, 0)
+            Total = CAdoData.GetDec(dr, 0)
             Fee = CAdoData.GetDec(dr, 1)
         End Sub
     End Class

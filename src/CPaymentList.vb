@@ -52,11 +52,15 @@ Partial Public Class CPaymentList
     End If
   End Function
 
-  ' Implement your own search logic that returns true 
-  ' if the object matches the search, or false otherwise
   Private Function Match(ByVal name As String, ByVal obj As CPayment) As Boolean
 
     If Not String.IsNullOrEmpty(name) Then
+      Dim id As Integer
+      If Integer.TryParse(name, id) AndAlso obj.PaymentId = id Then Return True
+      For Each s As String In New String() {obj.PaymentTransaction, obj.CustomerName, obj.CustomerEmail, obj.ProductName, _
+                                            obj.PaymentItemName, obj.PaymentFirstName, obj.PaymentLastName, obj.PaymentMemo}
+        If Not IsNothing(s) AndAlso s.ToLower.Contains(name) Then Return True
+      Next
       Return False
     Else
       Return True

@@ -82,7 +82,7 @@ Partial Public Class CReminder
    Public Const PRIMARY_KEY_NAME As String = "ReminderId"
 
    'Join Expressions
-   Public Shared JOIN_ORDER As String = (TABLE_NAME + (" INNER JOIN " + ("tblMcm_Orders" + (" ON ReminderOrderId=OrderId"))))
+   Public Shared JOIN_ORDER As String = (TABLE_NAME + (" INNER JOIN " + ("tblSyravia_Orders" + (" ON ReminderOrderId=OrderId"))))
 
 #End Region  'Class Members
 #End Region  'Overhead
@@ -116,7 +116,7 @@ Partial Public Class CReminder
    End Function
 
    Public Function SelectCountByCustomerId(customerId As Int32) As Int32
-      ' Uses JOIN_ORDER so that OrderCustomerId from tblMcm_Orders is available to the criteria.
+      ' Uses JOIN_ORDER so that OrderCustomerId from tblSyravia_Orders is available to the criteria.
       Return SelectCount(New CCriteriaList("OrderCustomerId", customerId), JOIN_ORDER)
    End Function
 

@@ -52,7 +52,11 @@ Public Class CReminderList
     Private Function Match(ByVal name As String, ByVal obj As CReminder) As Boolean
 
         If Not String.IsNullOrEmpty(name) Then
-
+            Dim id As Integer
+            If Integer.TryParse(name, id) Then Return obj.ReminderId = id
+            For Each s As String In New String() {obj.ProductName, obj.CustomerName, obj.CustomerEmail}
+                If Not IsNothing(s) AndAlso s.ToLower.Contains(name) Then Return True
+            Next
             Return False
         End If
         Return True
