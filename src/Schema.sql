@@ -162,14 +162,16 @@ CREATE TABLE tblMcm_CrowdSourcing (
 
 -- Orders with product and customer, and counts and sums of their reminders and payments.
 -- PaidAmount and PaidNet count only payments with PaymentIsOk = 1; PaymentCount counts all.
+-- TOTAL() is always a REAL, so these columns get one type in every row (the reader types a
+-- column from its first row: an INTEGER 0 there would cut a later 20.5 to 20).
 CREATE VIEW vwSyravia_Orders AS
 SELECT o.OrderId, o.OrderProductId, o.OrderCustomerId, o.OrderPriceHistorical, o.OrderIsPaid, o.OrderCreated,
     p.ProductName, c.CustomerName, c.CustomerEmail,
     (SELECT COUNT(*) FROM tblMcm_Reminders r WHERE r.ReminderOrderId = o.OrderId) AS ReminderCount,
     (SELECT COUNT(*) FROM tblSyravia_Payments y WHERE y.PaymentOrderId = o.OrderId) AS PaymentCount,
-    (SELECT COALESCE(SUM(y.PaymentAmountSgd), 0) FROM tblSyravia_Payments y
+    (SELECT TOTAL(y.PaymentAmountSgd) FROM tblSyravia_Payments y
         WHERE y.PaymentOrderId = o.OrderId AND y.PaymentIsOk = 1) AS PaidAmount,
-    (SELECT COALESCE(SUM(y.PaymentAmountSgd), 0) - COALESCE(SUM(y.PaymentFee), 0) FROM tblSyravia_Payments y
+    (SELECT TOTAL(y.PaymentAmountSgd) - TOTAL(y.PaymentFee) FROM tblSyravia_Payments y
         WHERE y.PaymentOrderId = o.OrderId AND y.PaymentIsOk = 1) AS PaidNet
 FROM tblSyravia_Orders o
 LEFT JOIN tblSyravia_Products p ON p.ProductId = o.OrderProductId

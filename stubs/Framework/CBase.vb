@@ -32,9 +32,11 @@ Namespace Framework
             InitValues_Custom()
         End Sub
 
-        ''' <summary>Loads the row with these keys; a trailing transaction (or Nothing) is used to read.</summary>
+        ''' <summary>Loads the row with these keys; a trailing transaction (or Nothing) is used to read.
+        ''' A stored row gets no InitValues_Custom, which is for new objects (e.g. COrder's empty child lists).</summary>
         Protected Sub New(ByVal dataSrc As CDataSrc, ByVal keys() As Object)
-            Me.New(dataSrc)
+            m_dataSrc = If(dataSrc, DefaultDataSrc())
+            InitValues_Auto()
             Dim rows As DataRowCollection = SelectRows(Nothing, KeyCriteria(keys), Nothing, Nothing, KeyTransaction(keys)).Tables(0).Rows
             If rows.Count = 0 Then Throw New Exception(TableName & ": no row with " & PrimaryKeyName & " " & Convert.ToString(keys(0)))
             ReadColumns(rows(0))
