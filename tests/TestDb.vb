@@ -10,6 +10,18 @@ Imports Xunit
 ''' CDataSrc.Default (from App.config) points at that file.
 ''' </summary>
 Public MustInherit Class DbTest
+    ''' <summary>
+    ''' Under Mono the first use of HttpRuntime hands ConfigurationManager over to the web
+    ''' configuration, which outside a web host reads machine.config only, losing the appSettings
+    ''' and mailSettings of App.config. The client configuration is put back.
+    ''' </summary>
+    Shared Sub New()
+        Dim field As Reflection.FieldInfo = GetType(Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim client As Object = field.GetValue(Nothing)
+        Dim cache As Web.Caching.Cache = Web.HttpRuntime.Cache
+        field.SetValue(Nothing, client)
+    End Sub
+
     Protected Sub New()
         Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         File.Delete("tests.db")
