@@ -209,11 +209,11 @@ Implements IComparable(Of CEmailTemplate)
                         t.Replace("LogoUrl", CConfig.WebsiteUrl_Logo)   ' for website email cast posts
                     Else
                         Try
-                            Dim x As New System.Net.Mail.Attachment(CConfig.WebsitePath_Logo)
+                            Dim x As New System.Net.Mail.Attachment(CConfig.WebsitePath_Logo) With {.ContentId = Guid.NewGuid.ToString}
                             msg.Attachments.Add(x)
                             ' The cid: reference points at the attachment with the matching
-                            ' Content-ID. Reading ContentId assigns a generated one if the
-                            ' attachment had none.
+                            ' Content-ID, set when the attachment is made (Mono does not
+                            ' generate one when ContentId is read).
                             t.Replace("LogoUrl", "cid:" & x.ContentId)
                         Catch ex As Exception
                             SchemaAudit.CAudit_Error.Log(ex, o.CustomerEmail, o.CustomerName)
@@ -224,7 +224,7 @@ Implements IComparable(Of CEmailTemplate)
                     If Not IsNothing(msg) Then
                         Try
                             If IsNothing(audioIcon) Then
-                                audioIcon = New System.Net.Mail.Attachment(CConfig.WebsitePath_AudioIcon)
+                                audioIcon = New System.Net.Mail.Attachment(CConfig.WebsitePath_AudioIcon) With {.ContentId = Guid.NewGuid.ToString}
                             End If
                             msg.Attachments.Add(audioIcon)
                             t.Replace("AudioImage", "cid:" & audioIcon.ContentId)
@@ -240,7 +240,7 @@ Implements IComparable(Of CEmailTemplate)
                     If Not IsNothing(msg) Then
                         Try
                             If IsNothing(manualIcon) Then
-                                manualIcon = New System.Net.Mail.Attachment(CConfig.WebsitePath_ManualIcon)
+                                manualIcon = New System.Net.Mail.Attachment(CConfig.WebsitePath_ManualIcon) With {.ContentId = Guid.NewGuid.ToString}
                             End If
                             msg.Attachments.Add(manualIcon)
                             t.Replace("ManualImage", "cid:" & manualIcon.ContentId)
@@ -285,7 +285,7 @@ Implements IComparable(Of CEmailTemplate)
                 ' the file is on disk. Otherwise it links to the website URL.
                 Case "ProductThumbAttachment" : If Not IsNothing(msg) AndAlso IO.File.Exists(CConfig.WebsitePath_ProductThumb(p)) Then
                         Try
-                            Dim x As New System.Net.Mail.Attachment(CConfig.WebsitePath_ProductThumb(p))
+                            Dim x As New System.Net.Mail.Attachment(CConfig.WebsitePath_ProductThumb(p)) With {.ContentId = Guid.NewGuid.ToString}
                             msg.Attachments.Add(x)
                             t.Replace(key, "cid:" & x.ContentId)
                         Catch ex As Exception
