@@ -2,7 +2,7 @@ Imports System.Xml.Linq
 Imports Framework
 Imports Xunit
 
-''' <summary>J17: the audit trail of audited entities in tblAudit, and the error log in tblAudit_Error.</summary>
+''' <summary>J17: the audit trail of audited entities in tblAudit (the error log is tested with the order e-mail).</summary>
 Public Class AuditTests
     Inherits DbTest
 
@@ -60,26 +60,5 @@ Public Class AuditTests
 
         AssertTrail("tblSyravia_Products", CStr(p.ProductId), "ProductName", "Track", "Track 1")
         AssertTrail("tblMcm_ProductTopics", p.ProductId & "," & t.TopicId, "PTTopicId", CStr(t.TopicId), CStr(t.TopicId))
-    End Sub
-
-    <Fact>
-    Public Sub AFailureIsLoggedWithTheCustomersEmailAndName()
-        Dim p As New CProduct() With {.ProductTypeId = 2, .ProductName = "Track"}
-        p.Save()
-        Dim c As New CCustomer() With {.CustomerEmail = "ann@shop.test", .CustomerName = "Ann"}
-        c.Save()
-        Dim o As New COrder() With {.Customer = c, .Product = p}
-        o.Save()
-        ' The audio icon is not on disk under WebsitePath, so attaching it fails: the failure is
-        ' logged and the icon's web URL is used instead.
-        Dim tem As New CEmailTemplate() With {.TemplateId = 32, .TemplateBody = "<img src='[AudioImage]'>", .TemplateTags = "AudioImage"}
-        Using msg As New Net.Mail.MailMessage()
-            Assert.Equal("<img src='http://shop.test/images/jane/audio_icon.jpg'>", tem.Process(o, msg))
-            Assert.Empty(msg.Attachments)
-        End Using
-
-        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM tblAudit_Error")))
-        Assert.Equal("ann@shop.test|Ann", Scalar("SELECT ErrorEmail || '|' || ErrorName FROM tblAudit_Error"))
-        Assert.Contains("audio_icon.jpg", CStr(Scalar("SELECT ErrorMessage FROM tblAudit_Error")))
     End Sub
 End Class
