@@ -3,15 +3,6 @@ Imports Xunit
 Public Class ButtonTests
     Inherits DbTest
 
-    Private Shared Function NewButton(ByVal name As String, ByVal code As String, ByVal price As Decimal) As CButton
-        Dim b As New CButton()
-        b.ButtonName = name
-        b.ButtonPaypalCode = code
-        b.ButtonPrice = price
-        b.Save()
-        Return b
-    End Function
-
     <Fact>
     Public Sub ButtonsAreSavedEditedDeletedAndCachedInPriceOrder()
         Dim gold As CButton = NewButton("Gold", "GOLD1", 30D)

@@ -5,26 +5,6 @@ Imports Xunit
 Public Class CatalogueTests
     Inherits DbTest
 
-    Private Shared Function NewProduct(ByVal name As String, ByVal type As EProductType, Optional ByVal parent As CProduct = Nothing, Optional ByVal button As CButton = Nothing) As CProduct
-        Dim p As New CProduct()
-        p.ProductName = name
-        p.ProductTypeId_ = type
-        p.ProductIsActive = True
-        p.Button = button
-        If parent IsNot Nothing Then p.ProductBelongsToProductId = parent.ProductId
-        p.Save()
-        Return p
-    End Function
-
-    Private Shared Function NewButton(ByVal price As Decimal) As CButton
-        Dim b As New CButton()
-        b.ButtonName = "Buy"
-        b.ButtonPaypalCode = "CODE" & price
-        b.ButtonPrice = price
-        b.Save()
-        Return b
-    End Function
-
     Private Shared Function NewFile(ByVal p As CProduct, ByVal name As String, ByVal size As Long) As CFile
         Dim f As New CFile()
         f.FileProductId = p.ProductId
@@ -41,15 +21,6 @@ Public Class CatalogueTests
         Return t
     End Function
 
-    Private Shared Function NewOrder(ByVal cust As CCustomer, ByVal prod As CProduct, ByVal isPaid As Boolean) As COrder
-        Dim ord As New COrder()
-        ord.Customer = cust
-        ord.Product = prod
-        ord.OrderIsPaid = isPaid
-        ord.Save()
-        Return ord
-    End Function
-
     Private Shared Function Names(ByVal list As IEnumerable(Of CProduct)) As String()
         Return list.Select(Function(p) p.ProductName).ToArray()
     End Function
@@ -61,7 +32,7 @@ Public Class CatalogueTests
     ' J2
     <Fact>
     Public Sub ProductsAreSavedEditedAndLookedUpThroughTheCache()
-        Dim gold As CButton = NewButton(30D)
+        Dim gold As CButton = NewButton("Buy", "CODE30", 30D)
         Dim conf As CProduct = NewProduct("Easter 2020", EProductType.ConferenceSet, Nothing, gold)
         conf.ProductImage = "set.jpg" : conf.ProductThumb = "set_t.jpg" : conf.ProductTiny = "set_s.jpg"
         conf.Save()
@@ -132,11 +103,8 @@ Public Class CatalogueTests
 
     <Fact>
     Public Sub ProductWithOrdersHasSalesFiguresAndItsDeleteIsRefusedMarkingItInactive()
-        Dim prod As CProduct = NewProduct("Easter 2020", EProductType.ConferenceSet, Nothing, NewButton(30D))
-        Dim cust As New CCustomer()
-        cust.CustomerEmail = "ann@shop.test"
-        cust.CustomerName = "Ann"
-        cust.Save()
+        Dim prod As CProduct = NewProduct("Easter 2020", EProductType.ConferenceSet, Nothing, NewButton("Buy", "CODE30", 30D))
+        Dim cust As CCustomer = NewCustomer("ann@shop.test", "Ann")
         Dim paid As COrder = NewOrder(cust, prod, True)
         NewOrder(cust, prod, False)
         For Each ok As Boolean In {True, False}
@@ -259,9 +227,7 @@ Public Class CatalogueTests
         Assert.Equal(5, Count("SELECT COUNT(*) FROM tblSyravia_ProductTypes"))
 
         ' A product with orders stops the delete, and the transaction rolls everything back
-        Dim cust As New CCustomer()
-        cust.CustomerEmail = "ann@shop.test"
-        cust.Save()
+        Dim cust As CCustomer = NewCustomer("ann@shop.test", "")
         NewOrder(cust, CProduct.Cache(0), False)
         Dim manual As CProductType = CProductType.Cache.GetById(CByte(EProductType.Manual))
         Assert.ThrowsAny(Of Exception)(Sub() manual.Delete())

@@ -5,25 +5,9 @@ Imports Xunit
 Public Class ConfigTests
     Inherits DbTest
 
-    Private Shared Function NewProduct(ByVal name As String, ByVal button As CButton) As CProduct
-        Dim p As New CProduct()
-        p.ProductTypeId = 1
-        p.ProductName = name
-        p.ProductImage = "rakes.jpg"
-        p.ProductThumb = "rakes_t.jpg"
-        p.ProductTiny = "rakes_s.jpg"
-        p.Button = button
-        p.Save()
-        Return p
-    End Function
-
     <Fact>
     Public Sub SiteUrlsAndPathsComeFromTheSettings()
-        Dim b As New CButton()
-        b.ButtonPaypalCode = "HB7"
-        b.ButtonPrice = 12D
-        b.Save()
-        Dim p As CProduct = NewProduct("Rakes & Hoes: Vol 1", b)
+        Dim p As CProduct = NewProduct("Rakes & Hoes: Vol 1", EProductType.ConferenceSet, button:=NewButton("", "HB7", 12D), active:=False, image:="rakes")
         Dim page As String = "conference_sets/" & p.ProductId & "/Rakes_and_Hoes_Vol_1.aspx"
 
         ' Spaces, "&" and ":" are replaced before encoding; anything else left is URL-encoded.
@@ -56,15 +40,8 @@ Public Class ConfigTests
         Assert.True(CConfig.Sandbox())
         Assert.Equal("https://www.sandbox.paypal.com/cgi-bin/webscr", CConfig.Paypal())
 
-        Dim b As New CButton()
-        b.ButtonPaypalCode = "HB7"
-        b.ButtonPrice = 12D
-        b.Save()
-        Dim p As CProduct = NewProduct("Rakes", b)
-        Dim c As New CCustomer()
-        c.CustomerEmail = "ann+x@shop.test"
-        c.CustomerName = "Ann"
-        c.Save()
+        Dim p As CProduct = NewProduct("Rakes", EProductType.ConferenceSet, button:=NewButton("", "HB7", 12D), active:=False, image:="rakes")
+        Dim c As CCustomer = NewCustomer("ann+x@shop.test", "Ann")
 
         ' An unsaved order without a customer: "orderId" in custom and an empty invoice.
         Dim o As New COrder()

@@ -36,39 +36,6 @@ Public Class EmailTests
         Return t
     End Function
 
-    Private Shared Function NewProduct(ByVal type As EProductType, ByVal name As String, Optional ByVal price As Decimal = 0D,
-                                       Optional ByVal parent As CProduct = Nothing, Optional ByVal sortOrder As Integer = 0) As CProduct
-        Dim p As New CProduct()
-        p.ProductTypeId_ = type
-        p.ProductLanguageId = 1
-        p.ProductName = name
-        p.ProductIsActive = True
-        p.ProductBelongsToSortOrder = sortOrder
-        If price > 0D Then
-            Dim b As New CButton()
-            b.ButtonName = name
-            b.ButtonPaypalCode = "CODE" & CInt(price)
-            b.ButtonPrice = price
-            b.Save()
-            p.Button = b
-        End If
-        If parent IsNot Nothing Then p.ProductBelongsToProductId = parent.ProductId
-        p.Save()
-        Return p
-    End Function
-
-    Private Shared Function NewOrder(ByVal p As CProduct) As COrder
-        Dim c As New CCustomer()
-        c.CustomerEmail = "bob@shop.test"
-        c.CustomerName = "Bob"
-        c.Save()
-        Dim o As New COrder()
-        o.Customer = c
-        o.Product = p
-        o.Save()
-        Return o
-    End Function
-
     Private Shared Function ErrorsLogged() As Long
         If CLng(Scalar("SELECT COUNT(*) FROM sqlite_master WHERE name = 'tblAudit_Error'")) = 0 Then Return 0
         Return CLng(Scalar("SELECT COUNT(*) FROM tblAudit_Error"))
@@ -78,7 +45,7 @@ Public Class EmailTests
     Public Sub CreateSavesTheOrderAndSendsTheDownloadEmail()
         NewTemplate(EEmailTemplate.Download, "<p>Dear [CustomerName]</p><img src=""[LogoUrl]""><p>[ProductNameAndPrice]</p>",
                     "CustomerName, LogoUrl, ProductNameAndPrice", "Your download: [ProductName]")
-        Dim p As CProduct = NewProduct(EProductType.AudioTrack, "Track One", 25D)
+        Dim p As CProduct = NewProduct("Track One", EProductType.AudioTrack, price:=25D)
 
         Dim o As COrder
         Dim m As Stubs.SmtpMessage
@@ -101,8 +68,8 @@ Public Class EmailTests
 
     <Fact>
     Public Sub CreateRefusesBadEmailUnknownOrFreeProduct()
-        Dim priced As CProduct = NewProduct(EProductType.AudioTrack, "Track One", 25D)
-        Dim free As CProduct = NewProduct(EProductType.AudioTrack, "Free Track")
+        Dim priced As CProduct = NewProduct("Track One", EProductType.AudioTrack, price:=25D)
+        Dim free As CProduct = NewProduct("Free Track", EProductType.AudioTrack)
         free.ProductIsFree = True
         free.Save()
 
@@ -116,8 +83,8 @@ Public Class EmailTests
     <Fact>
     Public Sub CreateFindsTheCustomerByEmailAndKeepsTheOrderWhenTheSendFails()
         NewTemplate(EEmailTemplate.Download, "Dear [CustomerName]", "CustomerName", "[ProductName]")
-        Dim p As CProduct = NewProduct(EProductType.Manual, "Manual One", 10D)
-        Dim bob As COrder = NewOrder(p)
+        Dim p As CProduct = NewProduct("Manual One", EProductType.Manual, price:=10D)
+        Dim bob As COrder = NewOrder(NewCustomer("bob@shop.test", "Bob"), p)
 
         ' No receiver is listening on the port, so the send fails.
         Dim o As COrder = COrder.Create(p.ProductId, "BOB@shop.test", "Robert", False)
@@ -136,8 +103,8 @@ Public Class EmailTests
                     "Dear [CustomerName] <[CustomerEmail]>, [ProductName] ([ProductNameEncoded]) costs [ProductPrice]. Pay: [PaymentUrl] Give: [DonateUrl] See: [ProductUrl] [LogoUrl] [AudioImage] [ProductDescription]",
                     "CustomerName, CustomerEmail, ProductName, ProductNameEncoded, ProductPrice, PaymentUrl, DonateUrl, ProductUrl, LogoUrl, AudioImage, NoSuchTag",
                     "[ProductName] - [ProductNameAndPrice] for [CustomerName]")
-        Dim p As CProduct = NewProduct(EProductType.AudioTrack, "Live Set 2", 1234.5D)
-        Dim o As COrder = NewOrder(p)
+        Dim p As CProduct = NewProduct("Live Set 2", EProductType.AudioTrack, price:=1234.5D)
+        Dim o As COrder = NewOrder(NewCustomer("bob@shop.test", "Bob"), p)
         Dim custom As String = "&custom=" & o.OrderId & "&ipn_test=1&invoice=bob%40shop.test"
 
         Assert.Equal("Dear Bob <bob@shop.test>, Live Set 2 (Live+Set+2) costs SGD1,234.50. Pay: " & Paypal & "CODE1234" & custom &
@@ -162,12 +129,12 @@ Public Class EmailTests
         NewTemplate(EEmailTemplate.Item_Manual, "<li>[ManualImage] [ProductName][FilesContainer]</li>", "ManualImage, ProductName, FilesContainer")
         NewTemplate(EEmailTemplate.Files_Container, "<ol>[FilesItems]</ol>", "FilesItems")
         NewTemplate(EEmailTemplate.Files_Item, "<i>[FileNameAndSize] [DownloadUrl]</i>", "FileNameAndSize, DownloadUrl")
-        Dim conf As CProduct = NewProduct(EProductType.ConferenceSet, "Camp", 50D)
+        Dim conf As CProduct = NewProduct("Camp", EProductType.ConferenceSet, price:=50D)
         conf.ProductThumb = "set_thumb.jpg"
         conf.Save()
         ' The manual comes first in the set, but items list audio tracks first.
-        Dim manual As CProduct = NewProduct(EProductType.Manual, "Notes", parent:=conf, sortOrder:=1)
-        Dim track As CProduct = NewProduct(EProductType.AudioTrack, "Talk", parent:=conf, sortOrder:=2)
+        Dim manual As CProduct = NewProduct("Notes", EProductType.Manual, parent:=conf, sortOrder:=1)
+        Dim track As CProduct = NewProduct("Talk", EProductType.AudioTrack, parent:=conf, sortOrder:=2)
         For Each f As Tuple(Of CProduct, String) In {Tuple.Create(track, "talk.mp3"), Tuple.Create(manual, "notes.pdf")}
             Dim file As New CFile()
             file.FileProductId = f.Item1.ProductId
@@ -175,7 +142,7 @@ Public Class EmailTests
             file.FileSize = 2048
             file.Save()
         Next
-        Dim o As COrder = NewOrder(conf)
+        Dim o As COrder = NewOrder(NewCustomer("bob@shop.test", "Bob"), conf)
 
         ' Without a message the images are web URLs.
         Dim web As String = "Camp:<ul><li>http://shop.test/images/jane/audio_icon.jpg Talk for Bob<ol><i>talk.mp3 (2 KB) http://dl.dropbox.com/u/00000000/talk.mp3</i></ol></li>" &
@@ -204,10 +171,10 @@ Public Class EmailTests
 
     <Fact>
     Public Sub TemplateForProductInfoFollowsTheProductType()
-        Assert.Equal(EEmailTemplate.Product_Info_Audio, CEmailTemplate.TemplateForProductInfo(NewProduct(EProductType.AudioTrack, "Talk")))
-        Assert.Equal(EEmailTemplate.Product_Info_Manual, CEmailTemplate.TemplateForProductInfo(NewProduct(EProductType.Manual, "Notes")))
-        Assert.Equal(EEmailTemplate.Product_Info_ConferenceSet, CEmailTemplate.TemplateForProductInfo(NewProduct(EProductType.ConferenceSet, "Camp")))
-        Assert.ThrowsAny(Of Exception)(Function() CEmailTemplate.TemplateForProductInfo(NewProduct(EProductType.Video, "Film")))
+        Assert.Equal(EEmailTemplate.Product_Info_Audio, CEmailTemplate.TemplateForProductInfo(NewProduct("Talk", EProductType.AudioTrack)))
+        Assert.Equal(EEmailTemplate.Product_Info_Manual, CEmailTemplate.TemplateForProductInfo(NewProduct("Notes", EProductType.Manual)))
+        Assert.Equal(EEmailTemplate.Product_Info_ConferenceSet, CEmailTemplate.TemplateForProductInfo(NewProduct("Camp", EProductType.ConferenceSet)))
+        Assert.ThrowsAny(Of Exception)(Function() CEmailTemplate.TemplateForProductInfo(NewProduct("Film", EProductType.Video)))
     End Sub
 
     <Fact>

@@ -10,40 +10,6 @@ Public Class OrderTests
 
     Private Const None As Integer = Int32.MinValue
 
-    Private Shared Function NewProduct(ByVal name As String, ByVal price As Decimal) As CProduct
-        Dim b As New CButton()
-        b.ButtonName = name
-        b.ButtonPaypalCode = "PP" & name.Length
-        b.ButtonPrice = price
-        b.Save()
-        Dim p As New CProduct()
-        p.ProductName = name
-        p.ProductTypeId_ = EProductType.AudioTrack
-        p.ProductLanguageId = CByte(ELanguage.English)
-        p.ProductIsActive = True
-        p.Button = b
-        p.Save()
-        Return p
-    End Function
-
-    Private Shared Function NewCustomer(ByVal email As String, ByVal name As String, ByVal news As Boolean) As CCustomer
-        Dim c As New CCustomer()
-        c.CustomerEmail = email
-        c.CustomerName = name
-        c.CustomerSendMeNewsletter = news
-        c.Save()
-        Return c
-    End Function
-
-    Private Shared Function NewOrder(ByVal cust As CCustomer, ByVal prod As CProduct, Optional ByVal paid As Boolean = False) As COrder
-        Dim o As New COrder()
-        o.Customer = cust
-        o.Product = prod
-        o.OrderIsPaid = paid
-        o.Save()
-        Return o
-    End Function
-
     Private Shared Function NewPayment(ByVal ord As COrder, ByVal amount As Decimal, ByVal fee As Decimal, ByVal ok As Boolean, ByVal details As String) As CPayment
         Dim d As Dictionary(Of String, String) = CPayment.Split(details)
         Dim p As New CPayment()
@@ -78,8 +44,8 @@ Public Class OrderTests
     Private o1, o2, o3 As COrder
 
     Private Sub MakeShop()
-        healing = NewProduct("Healing Conference", 20.5D)
-        prayer = NewProduct("Prayer Manual", 10D)
+        healing = NewProduct("Healing Conference", EProductType.AudioTrack, price:=20.5D)
+        prayer = NewProduct("Prayer Manual", EProductType.AudioTrack, price:=10D)
         ann = NewCustomer("ann@shop.test", "Ann Lee", True)
         bob = NewCustomer("bob@mail.test", "Bob Tan", False)
         o1 = NewOrder(ann, healing, True)

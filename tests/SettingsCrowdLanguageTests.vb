@@ -5,22 +5,6 @@ Imports Xunit
 Public Class SettingsCrowdLanguageTests
     Inherits DbTest
 
-    Private Shared Function NewProduct(ByVal name As String, ByVal type As EProductType, ByVal language As ELanguage, ByVal price As Decimal, Optional ByVal active As Boolean = True) As CProduct
-        Dim b As New CButton()
-        b.ButtonName = name
-        b.ButtonPaypalCode = "CODE" & name
-        b.ButtonPrice = price
-        b.Save()
-        Dim p As New CProduct()
-        p.ProductName = name
-        p.ProductTypeId_ = type
-        p.ProductLanguageId = CByte(language)
-        p.Button = b
-        p.ProductIsActive = active
-        p.Save()
-        Return p
-    End Function
-
     Private Shared Function NewSetting(ByVal id As Integer, ByVal name As String, ByVal type As ESettingType) As CSetting
         Dim s As New CSetting()
         s.SettingId = id
@@ -37,7 +21,7 @@ Public Class SettingsCrowdLanguageTests
 
     <Fact>
     Public Sub SettingsKeepTypedValuesAndShowAValueLabel()
-        Dim track As CProduct = NewProduct("Track One", EProductType.AudioTrack, ELanguage.English, 5D)
+        Dim track As CProduct = NewProduct("Track One", EProductType.AudioTrack, price:=5D, language:=ELanguage.English)
         Dim text As CSetting = NewSetting(1, "Welcome", ESettingType.Text)
         text.SettingString = "<b>" & New String("x"c, 70)
         Dim flag As CSetting = NewSetting(2, "Open", ESettingType.Boolean)
@@ -151,8 +135,8 @@ Public Class SettingsCrowdLanguageTests
 
     <Fact>
     Public Sub SubmissionsAreRecordedAcceptedAndListed()
-        Dim talk As CProduct = NewProduct("Talk", EProductType.AudioTrack, ELanguage.English, 5D)
-        Dim book As CProduct = NewProduct("Book", EProductType.Manual, ELanguage.Chinese_Simplified, 8D)
+        Dim talk As CProduct = NewProduct("Talk", EProductType.AudioTrack, price:=5D, language:=ELanguage.English)
+        Dim book As CProduct = NewProduct("Book", EProductType.Manual, price:=8D, language:=ELanguage.Chinese_Simplified)
         Dim ann As CCrowdSourcing = Submit(ESubmissionType.Transcription, talk, ELanguage.English, "Ann", "talk.txt")
         Dim bob As CCrowdSourcing = Submit(ESubmissionType.Corrections, talk, ELanguage.Chinese_Simplified, "Bob")
         Dim cat As CCrowdSourcing = Submit(ESubmissionType.Transcription, book, ELanguage.Chinese_Simplified, "Cat", "book.txt")
@@ -185,7 +169,7 @@ Public Class SettingsCrowdLanguageTests
 
     <Fact>
     Public Sub SubmissionTypesAreLookedUpAndCounted()
-        Dim talk As CProduct = NewProduct("Talk", EProductType.AudioTrack, ELanguage.English, 5D)
+        Dim talk As CProduct = NewProduct("Talk", EProductType.AudioTrack, price:=5D, language:=ELanguage.English)
         Submit(ESubmissionType.Missing_Notes, talk, ELanguage.English, "Ann", "notes.pdf")
         Submit(ESubmissionType.Missing_Notes, talk, ELanguage.English, "Bob", "notes2.pdf")
 
@@ -202,10 +186,10 @@ Public Class SettingsCrowdLanguageTests
 
     <Fact>
     Public Sub LanguagesListTheirProductsWithCounts()
-        NewProduct("Talk", EProductType.AudioTrack, ELanguage.English, 5D)
-        NewProduct("Talk ZH", EProductType.AudioTrack, ELanguage.Chinese_Simplified, 5D)
-        NewProduct("Book ZH", EProductType.Manual, ELanguage.Chinese_Simplified, 8D)
-        NewProduct("Old ZH", EProductType.Manual, ELanguage.Chinese_Simplified, 8D, active:=False)
+        NewProduct("Talk", EProductType.AudioTrack, price:=5D, language:=ELanguage.English)
+        NewProduct("Talk ZH", EProductType.AudioTrack, price:=5D, language:=ELanguage.Chinese_Simplified)
+        NewProduct("Book ZH", EProductType.Manual, price:=8D, language:=ELanguage.Chinese_Simplified)
+        NewProduct("Old ZH", EProductType.Manual, price:=8D, language:=ELanguage.Chinese_Simplified, active:=False)
         Dim french As New CLanguage()
         french.LanguageName = "French"
         french.LanguageNative = "Français"
@@ -226,8 +210,8 @@ Public Class SettingsCrowdLanguageTests
 
     <Fact>
     Public Sub DeletingALanguageMovesItsProductsToLanguageOne()
-        Dim talk As CProduct = NewProduct("Talk ZH", EProductType.AudioTrack, ELanguage.Chinese_Simplified, 5D)
-        Dim book As CProduct = NewProduct("Book TW", EProductType.Manual, ELanguage.Chinese_Traditional, 8D)
+        Dim talk As CProduct = NewProduct("Talk ZH", EProductType.AudioTrack, price:=5D, language:=ELanguage.Chinese_Simplified)
+        Dim book As CProduct = NewProduct("Book TW", EProductType.Manual, price:=8D, language:=ELanguage.Chinese_Traditional)
         Assert.Equal(1, CLanguage.Cache.GetById(CByte(ELanguage.Chinese_Simplified)).Products.Count)
 
         CLanguage.Cache.GetById(CByte(ELanguage.Chinese_Simplified)).Delete()

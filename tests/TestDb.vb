@@ -52,4 +52,53 @@ Public MustInherit Class DbTest
             conn.Close()
         End Try
     End Function
+
+    Protected Shared Function NewButton(ByVal name As String, ByVal code As String, ByVal price As Decimal) As CButton
+        Dim b As New CButton()
+        b.ButtonName = name
+        b.ButtonPaypalCode = code
+        b.ButtonPrice = price
+        b.Save()
+        Return b
+    End Function
+
+    ''' <summary>
+    ''' A saved product. Without a button, a price above 0 gets a new button named after the product with
+    ''' PayPal code "CODE" and the whole price. An image "x" sets x.jpg, x_t.jpg and x_s.jpg.
+    ''' </summary>
+    Protected Shared Function NewProduct(ByVal name As String, ByVal type As EProductType, Optional ByVal parent As CProduct = Nothing,
+                                         Optional ByVal button As CButton = Nothing, Optional ByVal price As Decimal = 0D,
+                                         Optional ByVal language As ELanguage = ELanguage.English, Optional ByVal active As Boolean = True,
+                                         Optional ByVal sortOrder As Integer = 0, Optional ByVal image As String = Nothing) As CProduct
+        Dim p As New CProduct()
+        p.ProductName = name
+        p.ProductTypeId_ = type
+        p.ProductLanguageId = CByte(language)
+        p.ProductIsActive = active
+        p.ProductBelongsToSortOrder = sortOrder
+        If image IsNot Nothing Then p.ProductImage = image & ".jpg" : p.ProductThumb = image & "_t.jpg" : p.ProductTiny = image & "_s.jpg"
+        If button Is Nothing AndAlso price > 0D Then button = NewButton(name, "CODE" & CInt(price), price)
+        p.Button = button
+        If parent IsNot Nothing Then p.ProductBelongsToProductId = parent.ProductId
+        p.Save()
+        Return p
+    End Function
+
+    Protected Shared Function NewCustomer(ByVal email As String, ByVal name As String, Optional ByVal news As Boolean = False) As CCustomer
+        Dim c As New CCustomer()
+        c.CustomerEmail = email
+        c.CustomerName = name
+        c.CustomerSendMeNewsletter = news
+        c.Save()
+        Return c
+    End Function
+
+    Protected Shared Function NewOrder(ByVal cust As CCustomer, ByVal prod As CProduct, Optional ByVal paid As Boolean = False) As COrder
+        Dim o As New COrder()
+        o.Customer = cust
+        o.Product = prod
+        o.OrderIsPaid = paid
+        o.Save()
+        Return o
+    End Function
 End Class
