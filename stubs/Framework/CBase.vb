@@ -221,9 +221,6 @@ Namespace Framework
         Protected Function SelectWhere(ByVal where As CCriteriaList) As System.Collections.IList
             Return SelectWhere(Nothing, where, Nothing, Nothing, Nothing)
         End Function
-        Protected Function SelectWhere(ByVal where As CCriteriaList, ByVal tableOrJoin As String) As System.Collections.IList
-            Return SelectWhere(Nothing, where, tableOrJoin, Nothing, Nothing)
-        End Function
         Protected Function SelectWhere(ByVal where As CCriteriaList, ByVal tableOrJoin As String, ByVal orderBy As String) As System.Collections.IList
             Return SelectWhere(Nothing, where, tableOrJoin, orderBy, Nothing)
         End Function
@@ -278,9 +275,6 @@ Namespace Framework
             Return SelectWhere(New CCriteriaList(PrimaryKeyName, ESign.In, ids), tx)
         End Function
 
-        Public Function SelectCount() As Integer
-            Return SelectCount(CType(Nothing, CCriteriaList))
-        End Function
         Public Function SelectCount(ByVal where As CCriteriaList) As Integer
             Return SelectCount(where, Nothing)
         End Function
