@@ -553,11 +553,9 @@ Imports Framework
 
     Public Sub SortAlphabetically()
 
-        For Each item As CProduct In Me
-            ' Every item gets sort order zero. The change is saved and the product cache is
-            ' dropped so the next load reads the new values.
-            item.ProductBelongsToSortOrder = 0
-        Next
+        ' The items are numbered 0 to n-1 in name order. The change is saved and the product
+        ' cache is dropped so the next load reads the new values.
+        SortBy("ProductName").ResetOrdinals()
         SaveAll()
         CProduct.Cache = Nothing
 

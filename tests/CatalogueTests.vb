@@ -135,7 +135,7 @@ Public Class CatalogueTests
     End Sub
 
     <Fact>
-    Public Sub ProductDeleteWithoutOrdersTakesChildrenFilesAndTopicLinks()
+    Public Sub ProductDeleteTakesChildrenFilesAndTopicLinksOrRollsBackWhenAChildHasOrders()
         Dim conf As CProduct = NewProduct("Easter 2020", EProductType.ConferenceSet)
         Dim track As CProduct = NewProduct("Opening Session", EProductType.AudioTrack, conf)
         Dim other As CProduct = NewProduct("Healing", EProductType.Video)
@@ -155,10 +155,22 @@ Public Class CatalogueTests
         Assert.Equal(1, Count("SELECT COUNT(*) FROM tblMcm_ProductTopics WHERE PTProductId = " & other.ProductId))
         Assert.Equal(1, Count("SELECT COUNT(*) FROM tblMcm_ProductTopics"))
         Assert.Equal({"Healing"}, Names(topic.Products))
+
+        ' A child with orders stops the delete: the transaction rolls back, and the caches show the rows again
+        Dim easter As CProduct = NewProduct("Easter 2021", EProductType.ConferenceSet)
+        Dim ordered As CProduct = NewProduct("Talk A", EProductType.AudioTrack, easter, sortOrder:=1)
+        NewFile(NewProduct("Talk B", EProductType.AudioTrack, easter), "b.mp3", 5)
+        NewOrder(NewCustomer("ann@shop.test", "Ann"), ordered)
+        Assert.ThrowsAny(Of Exception)(Sub() easter.Delete())
+        Assert.Equal({"Talk B", "Talk A"}, Names(easter.Children))
+        Assert.True(easter.Children.All(Function(p) p.ProductIsActive))
+        Assert.Equal("b.mp3", easter.Files.Single().FileName)
+        easter.Children(0).Delete()
+        Assert.Equal({"Talk A"}, Names(easter.Children))
     End Sub
 
     <Fact>
-    Public Sub MoveUpMoveDownRenumberAndSaveAndSortAlphabeticallyZeroesTheOrder()
+    Public Sub MoveUpMoveDownAndSortAlphabeticallyRenumberAndSave()
         Dim conf As CProduct = NewProduct("Easter 2020", EProductType.ConferenceSet)
         For i As Integer = 0 To 2
             Dim p As CProduct = NewProduct("Talk " & i, EProductType.AudioTrack, conf)
@@ -178,10 +190,9 @@ Public Class CatalogueTests
         Assert.Equal({"Talk 2", "Talk 0", "Talk 1"}, Names(conf.Children))
         Assert.Equal(1, Count("SELECT ProductBelongsToSortOrder FROM tblSyravia_Products WHERE ProductName = 'Talk 0'"))
 
-        ' As written: every sort order becomes 0, leaving the newest first
         conf.Children.SortAlphabetically()
-        Assert.Equal({"Talk 2", "Talk 1", "Talk 0"}, Names(conf.Children))
-        Assert.Equal(0, Count("SELECT SUM(ProductBelongsToSortOrder) FROM tblSyravia_Products"))
+        Assert.Equal({"Talk 0", "Talk 1", "Talk 2"}, Names(conf.Children))
+        Assert.Equal(3, Count("SELECT SUM(ProductBelongsToSortOrder) FROM tblSyravia_Products"))
     End Sub
 
     ' J3
@@ -229,10 +240,13 @@ Public Class CatalogueTests
         ' A product with orders stops the delete, and the transaction rolls everything back
         Dim cust As CCustomer = NewCustomer("ann@shop.test", "")
         NewOrder(cust, CProduct.Cache(0), False)
+        NewProduct("Guide", EProductType.Manual, sortOrder:=-1)
+        NewProduct("Index", EProductType.Manual, sortOrder:=-1)
         Dim manual As CProductType = CProductType.Cache.GetById(CByte(EProductType.Manual))
         Assert.ThrowsAny(Of Exception)(Sub() manual.Delete())
         Assert.Equal(1, Count("SELECT COUNT(*) FROM tblSyravia_ProductTypes WHERE TypeId = 3"))
-        Assert.Equal(1, Count("SELECT COUNT(*) FROM tblSyravia_Products WHERE ProductIsActive = 1"))
+        Assert.Equal(3, Count("SELECT COUNT(*) FROM tblSyravia_Products WHERE ProductIsActive = 1"))
+        Assert.Equal("Manual (3)", CProductType.Cache.GetById(CByte(EProductType.Manual)).TypeNameAndCount)
     End Sub
 
     ' J4

@@ -97,11 +97,14 @@ Public Class ListTests
         list(0).Delete()
         list.RemoveAt(0)
         Dim other As CDataSrc = OtherDb()
+        Assert.Equal(2, CButton.Cache.Count)
 
         Dim clones As CButtonList = list.Clone(other)
         Assert.Equal({20D, 30D}, Prices(clones))
         Assert.Equal({1, 2}, clones.Ids)
         Assert.True(clones.All(Function(b) b.DataSrc Is other))
+        Assert.True(CButton.Cache.All(Function(b) b.DataSrc Is CDataSrc.Default))
+        Assert.Equal(2, CButton.Cache.Count)
         Assert.Equal({20D, 30D}, Prices(New CButton(other).SelectAll()))
         Assert.Equal(2L, Count())
 
@@ -158,6 +161,10 @@ Public Class ListTests
             Assert.True(list.Count > 0)
             Export(list)
         Next
+        ' Unset markers are empty cells, bytes are Base64
+        NewProduct("Free", EProductType.AudioTrack)
+        Assert.DoesNotContain(Integer.MinValue.ToString(), Export(CProduct.Cache))
+        Assert.Contains("," & Convert.ToBase64String(r.ReminderMessageHtmlGz) & ",", Export(lists(7)))
     End Sub
 
     ''' <summary>Exports list to a file and to a response; both give the same text, which is returned.</summary>

@@ -104,7 +104,7 @@ Namespace Framework
         End Sub
         Protected Overridable Sub CacheDelete()
         End Sub
-        Protected Overridable Sub CacheClear()
+        Protected Friend Overridable Sub CacheClear()
         End Sub
 
         Private ReadOnly Property SelectFrom() As String
@@ -152,10 +152,10 @@ Namespace Framework
                     End Function)
                 If Not InsertPrimaryKey Then PrimaryKeyValue = Convert.ToInt32(id)
                 m_insertPending = False
-                CacheInsert()
+                Cached(AddressOf CacheInsert, txOrNull)
             Else
                 m_dataSrc.Update(values, New CWhere(TableName, Nothing, KeyCriteria()), txOrNull)
-                CacheUpdate()
+                Cached(AddressOf CacheUpdate, txOrNull)
             End If
         End Sub
 
@@ -165,7 +165,15 @@ Namespace Framework
 
         Public Overridable Sub Delete(ByVal txOrNull As IDbTransaction)
             m_dataSrc.ExecuteNonQuery("DELETE FROM " & TableName, txOrNull, Function(cmd) CDataSrc.WhereSql(KeyCriteria(), cmd))
-            CacheDelete()
+            Cached(AddressOf CacheDelete, txOrNull)
+        End Sub
+
+        ''' <summary>The caches hold the default source's rows, so only its objects patch them.
+        ''' A Bulk transaction notes the object, so that its rollback drops the class's cache.</summary>
+        Private Sub Cached(ByVal hook As Action, ByVal txOrNull As IDbTransaction)
+            If m_dataSrc IsNot DefaultDataSrc() Then Exit Sub
+            hook()
+            CDataSrc.Touched(txOrNull, Me)
         End Sub
 
         ''' <summary>Deletes obj, and whatever its Delete(tx) takes with it, in one transaction.</summary>

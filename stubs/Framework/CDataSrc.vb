@@ -119,11 +119,22 @@ Namespace Framework
 
 #Region "Bulk"
 
-        ''' <summary>Runs action on every item inside one transaction; a failure rolls all back.</summary>
+        ' The objects saved or deleted so far in each open Bulk transaction.
+        Private Shared ReadOnly _touched As New Concurrent.ConcurrentDictionary(Of IDbTransaction, List(Of CBase))
+
+        Friend Shared Sub Touched(ByVal tx As IDbTransaction, ByVal obj As CBase)
+            Dim list As List(Of CBase) = Nothing
+            If tx IsNot Nothing AndAlso _touched.TryGetValue(tx, list) Then list.Add(obj)
+        End Sub
+
+        ''' <summary>Runs action on every item inside one transaction; a failure rolls all back, and
+        ''' drops the caches of the classes touched, whose hooks ran as the rows changed.</summary>
         Private Sub Bulk(ByVal list As System.Collections.IEnumerable, ByVal isolation As IsolationLevel, ByVal action As Action(Of CBase, IDbTransaction))
             Dim conn As IDbConnection = Connection
             Try
                 Dim tx As IDbTransaction = conn.BeginTransaction(isolation)
+                Dim touched As New List(Of CBase)
+                _touched(tx) = touched
                 Try
                     For Each item As CBase In list
                         action(item, tx)
@@ -131,7 +142,12 @@ Namespace Framework
                     tx.Commit()
                 Catch
                     tx.Rollback()
+                    For Each obj As CBase In touched.GroupBy(Function(o) o.GetType()).Select(Function(g) g.First())
+                        obj.CacheClear()
+                    Next
                     Throw
+                Finally
+                    _touched.TryRemove(tx, touched)
                 End Try
             Finally
                 conn.Close()
@@ -161,7 +177,9 @@ Namespace Framework
         Public Shared Sub ExportToCsv(ByVal values As System.Collections.IEnumerable, ByVal writer As TextWriter)
             Dim cells As New List(Of String)
             For Each value As Object In values
-                Dim s As String = If(value Is Nothing OrElse value Is DBNull.Value, "", Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture))
+                ' Unset markers are empty cells, as saves store them as NULL; bytes are Base64, as in ToXml.
+                value = CBaseCommon.NullVal(value)
+                Dim s As String = If(value Is DBNull.Value, "", If(TypeOf value Is Byte(), Convert.ToBase64String(CType(value, Byte())), Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture)))
                 If s.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then s = """" & s.Replace("""", """""") & """"
                 cells.Add(s)
             Next
