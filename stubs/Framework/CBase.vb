@@ -416,13 +416,17 @@ Namespace Framework
             Dim s As String
             If TypeOf value Is Date Then
                 s = XmlConvert.ToString(CDate(value), XmlDateTimeSerializationMode.RoundtripKind)
-            ElseIf TypeOf value Is Byte() Then
-                s = Convert.ToBase64String(CType(value, Byte()))
             Else
-                s = Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
+                s = ToText(value)
             End If
             w.WriteElementString(name, s)
         End Sub
+
+        ''' <summary>A value as invariant text, bytes as Base64 (for XML and CSV).</summary>
+        Friend Shared Function ToText(ByVal value As Object) As String
+            If TypeOf value Is Byte() Then Return Convert.ToBase64String(CType(value, Byte()))
+            Return Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
+        End Function
     End Class
 
     ''' <summary>Turns the classes' "unset" markers into database NULLs.</summary>

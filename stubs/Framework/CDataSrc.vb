@@ -179,7 +179,7 @@ Namespace Framework
             For Each value As Object In values
                 ' Unset markers are empty cells, as saves store them as NULL; bytes are Base64, as in ToXml.
                 value = CBaseCommon.NullVal(value)
-                Dim s As String = If(value Is DBNull.Value, "", If(TypeOf value Is Byte(), Convert.ToBase64String(CType(value, Byte())), Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture)))
+                Dim s As String = If(value Is DBNull.Value, "", CBaseDynamic.ToText(value))
                 If s.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then s = """" & s.Replace("""", """""") & """"
                 cells.Add(s)
             Next
