@@ -138,9 +138,9 @@ Public Class CButtonList
 
     Public Sub New(ByVal list As CButtonList)
         MyBase.New(CType(list, System.Collections.Generic.IEnumerable(Of CButton)))
-        ' The copy shares the source list's index dictionary, so Add and Remove on either list
-        ' change it. Index rebuilds whenever its count no longer matches.
-        Me._index = list._index
+        ' The copy gets its own copy of the source list's index dictionary, so Add and Remove on
+        ' either list leave the other's index alone.
+        If Not IsNothing(list._index) Then Me._index = New Dictionary(Of Int32, CButton)(list._index)
     End Sub
 
     Public Sub New(ByVal list As System.Collections.IList)

@@ -23,12 +23,12 @@ Public Class CCrowdSourcingList
     End Sub
 
     ''' <summary>
-    ''' The copy shares the same id dictionary instance as the source list. Add or Remove on
-    ''' either list changes it for both, until Index finds a count mismatch and rebuilds it.
+    ''' The copy gets its own copy of the source list's id dictionary, so Add or Remove on either
+    ''' list leaves the other's index alone.
     ''' </summary>
     Public Sub New(ByVal list As CCrowdSourcingList)
       MyBase.New(list)
-      _index = list._index
+      If Not IsNothing(list._index) Then _index = New Dictionary(Of Integer, CCrowdSourcing)(list._index)
     End Sub
 
     ''' <summary>

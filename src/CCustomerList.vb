@@ -128,11 +128,11 @@ Public Class CCustomerList
 		MyBase.New(capacity)
 	End Sub
 	''' <summary>
-	''' The copy shares the source's index dictionary instance, not a copy of it.
+	''' The copy gets its own copy of the source's index dictionary.
 	''' </summary>
 	Public Sub New(ByVal list As CCustomerList)
 		MyBase.New(list)
-		_index = list._index
+		If Not IsNothing(list._index) Then _index = New Dictionary(Of System.Int32, CCustomer)(list._index)
 	End Sub
 	Public Sub New(ByVal list As IList)
 		MyBase.New(list.Count)

@@ -161,9 +161,9 @@ Public Class CEmailTemplateList
 
   Public Sub New(ByVal list As CEmailTemplateList)
 				MyBase.New(list)
-    ' The copy shares the same dictionary instance as the source list, so index changes made
-    ' through either list are seen by both.
-    _index = list._index
+    ' The copy gets its own copy of the source list's dictionary, so index changes made through
+    ' either list stay out of the other.
+    If Not IsNothing(list._index) Then _index = New Dictionary(Of Integer, CEmailTemplate)(list._index)
   End Sub
 
   Public Sub New(ByVal list As IList)

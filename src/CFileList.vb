@@ -262,9 +262,9 @@ Public Class CFileList
     ''' <param name="list"></param>
     Public Sub New(ByVal list As CFileList)
         MyBase.New(list)
-        ' The copy holds the same dictionary instance as the source, so an Add or Remove on either
-        ' list changes the index both use.
-        _index = list._index ' Share the index.
+        ' The copy gets its own copy of the source's dictionary, so an Add or Remove on either list
+        ' leaves the other's index alone.
+        If Not IsNothing(list._index) Then _index = New Dictionary(Of Integer, CFile)(list._index)
     End Sub
 
     Public Sub New(ByVal list As IList)

@@ -276,9 +276,9 @@ Public Class COrderList
     ''' </summary>
     Public Sub New(ByVal list As COrderList)
         MyBase.New(list)
-        ' This reuses the source's dictionary instance rather than copying it. Adds or removes
-        ' on either list then change the index both lists use.
-        _index = list._index
+        ' The copy gets its own copy of the source's dictionary, so adds or removes on either
+        ' list leave the other's index alone.
+        If Not IsNothing(list._index) Then _index = New Dictionary(Of Integer, COrder)(list._index)
     End Sub
 
     Public Sub New(ByVal list As IList)

@@ -40,10 +40,9 @@ Partial Public Class CPaymentList
   ''' </summary>
   ''' <param name="list">The original list.</param>
   Public Sub New(ByVal list As CPaymentList)
-    ' The copy shares the same index dictionary with the original list.
+    ' The copy gets its own copy of the original list's index dictionary.
     MyBase.New(list)
-    ' the index is always a shared object
-    _index = list._index
+    If Not IsNothing(list._index) Then _index = New Dictionary(Of Integer, CPayment)(list._index)
   End Sub
 
   ''' <summary>

@@ -200,9 +200,9 @@ Imports Framework
     End Sub
     Public Sub New(ByVal list As CProductList)
         MyBase.New(list)
-        ' The copy shares the source's id dictionary rather than getting its own. Index rebuilds a
-        ' fresh one once the counts differ.
-        _index = list._index
+        ' The copy gets its own copy of the source's id dictionary, so Add or Remove on either list
+        ' leaves the other's index alone.
+        If Not IsNothing(list._index) Then _index = New Dictionary(Of Integer, CProduct)(list._index)
     End Sub
     ''' <summary>
     ''' Items are added through the base Add, so no id index is kept here. Each element must be a

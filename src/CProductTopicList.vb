@@ -236,8 +236,8 @@ Public Class CProductTopicList
     End Sub
     Public Sub New(ByVal list As CProductTopicList)
         MyBase.New(list)
-        ' The copy shares the same index dictionary instance as the source list, not a copy of it.
-        _index = list._index
+        ' The copy gets its own copy of the source list's index dictionary.
+        If Not IsNothing(list._index) Then _index = New Dictionary(Of String, CProductTopic)(list._index)
     End Sub
     ''' <summary>
     ''' Every element must be a CProductTopic or the cast throws. Items are added through the base

@@ -145,9 +145,9 @@ Public Class CProductTypeList
   End Sub
   Public Sub New(ByVal list As CProductTypeList)
     MyBase.New(list)
-    ' The copy refers to the same index dictionary as the source, so changes made through either
-    ' list show up in both.
-    Me._index = list._index
+    ' The copy gets its own copy of the source's index dictionary, so changes made through either
+    ' list stay out of the other.
+    If Not IsNothing(list._index) Then Me._index = New Dictionary(Of Byte, CProductType)(list._index)
   End Sub
   Public Sub New(ByVal list As IList)
     MyBase.New(list.Count)

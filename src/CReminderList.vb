@@ -161,9 +161,9 @@ Public Class CReminderList
 
     Public Sub New(ByVal list As CReminderList)
         MyBase.New(list)
-        ' Both lists now hold the same dictionary instance, so an Add on either list also
-        ' writes into the other's index.
-        _index = list._index
+        ' The copy gets its own copy of the source's dictionary, so an Add on either list leaves
+        ' the other's index alone.
+        If Not IsNothing(list._index) Then _index = New Dictionary(Of Integer, CReminder)(list._index)
     End Sub
 
     Public Sub New(ByVal list As System.Collections.IList)

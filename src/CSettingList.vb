@@ -128,9 +128,9 @@ Public Class CSettingList
 		MyBase.New(capacity)
 	End Sub
 	Public Sub New(ByVal list As CSettingList)
-		' The copy shares the source's id index dictionary.
+		' The copy gets its own copy of the source's id index dictionary.
 		MyBase.New(list)
-		_index = list._index
+		If Not IsNothing(list._index) Then _index = New Dictionary(Of Integer, CSetting)(list._index)
 	End Sub
 	Public Sub New(ByVal list As System.Collections.IList)
 		MyBase.New(list.Count)

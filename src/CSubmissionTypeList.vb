@@ -129,9 +129,9 @@ Public Class CSubmissionTypeList
 
     Public Sub New(ByVal list As CSubmissionTypeList)
         MyBase.New(list)
-        ' The copy shares the source's index dictionary rather than a copy of it, so adding to
-        ' either list writes into the same dictionary.
-        _index = list._index
+        ' The copy gets its own copy of the source's index dictionary, so adding to either list
+        ' leaves the other's index alone.
+        If Not IsNothing(list._index) Then _index = New Dictionary(Of Byte, CSubmissionType)(list._index)
     End Sub
 
     Public Sub New(ByVal list As IList)

@@ -160,13 +160,12 @@ Imports System.IO
   End Sub
 
   ''' <summary>
-  ''' The copy shares the id index dictionary with the source list, so Add or Remove on either list
-  ''' changes that shared dictionary; Index rebuilds it whenever its count no longer matches the
-  ''' list.
+  ''' The copy gets its own copy of the source list's id index dictionary, so Add or Remove on
+  ''' either list leaves the other's index alone.
   ''' </summary>
   Public Sub New(ByVal list As CTopicList)
     MyBase.New(list)
-    Me._index = list._index
+    If Not IsNothing(list._index) Then Me._index = New Dictionary(Of Int32, CTopic)(list._index)
   End Sub
 
   Public Sub New(ByVal list As IList)

@@ -942,9 +942,9 @@ Public Class CLanguageList
 	''' </summary>
 	Public Sub New(ByVal list As CLanguageList)
 		MyBase.New(list)
-		' The index dictionary is shared with the source list, not copied. Add and Remove on
-		' either list update it for both, until Index replaces it with a new one on one side.
-		m_index = list.m_index
+		' The index dictionary is copied from the source list, so Add and Remove on either list
+		' leave the other's index alone.
+		If Not IsNothing(list.m_index) Then m_index = New Dictionary(Of Byte, CLanguage)(list.m_index)
 	End Sub
 
 	''' <summary>

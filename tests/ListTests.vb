@@ -60,6 +60,13 @@ Public Class ListTests
         Dim ids As List(Of Integer) = list.Ids
         Assert.Equal({40D, 30D}, Prices(list.GetByIds(New List(Of Integer) From {ids(3), 999, ids(0)})))
 
+        ' A copy that swaps one button for another leaves this list's id lookups as they were.
+        Dim copy As New CButtonList(list)
+        copy.Remove(list(0))
+        copy.Add(Buttons(50D)(0))
+        Assert.Same(list(0), list.GetById(ids(0)))
+        Assert.Null(list.GetById(copy(3).ButtonId))
+
         Assert.False(list.HaveSameValue("ButtonPrice"))
         list.SetSameValue("ButtonPrice", 5D)
         Assert.True(list.HaveSameValue("ButtonPrice"))
