@@ -269,8 +269,7 @@ Public Class CButtonList
     Public ReadOnly Property Ids() As List(Of Int32)
         Get
             Dim thisList As CButtonList = Me
-            ' Built on the first read and then returned as is; later Add or Remove calls do not
-            ' change it.
+            ' Built on the first read and then returned as is until Add or Remove drops it.
             If m_ids Is Nothing Then
                 Dim list As List(Of Int32) = New List(Of Int32)(thisList.Count)
                 For Each obj As CButton In thisList
@@ -310,6 +309,7 @@ Public Class CButtonList
         End If
 
         MyBase.Add(item)
+        ResetIndexes()
     End Sub
 
     Public Overloads Sub Remove(ByVal item As CButton)
@@ -320,6 +320,15 @@ Public Class CButtonList
         End If
 
         MyBase.Remove(item)
+        ResetIndexes()
+    End Sub
+
+    ''' <summary>
+    ''' Add and Remove drop the id list, so it is built
+    ''' afresh from the current items on its next read.
+    ''' </summary>
+    Private Sub ResetIndexes()
+        m_ids = Nothing
     End Sub
 
     Public Overloads Sub Add(ByVal itemsToAdd As IList(Of CButton))

@@ -284,8 +284,7 @@ Public Class CCrowdSourcingList
   Public ReadOnly Property Ids As List(Of Integer)
     Get
       Dim thus As CCrowdSourcingList = Me
-      ' Built once from the items present at first read. Later Add or Remove calls do not
-      ' refresh it.
+      ' Built from the items present at first read, and again after Add or Remove.
       If (m_ids Is Nothing) Then
         Dim l As New List(Of Integer)(Me.Count)
         Dim item As CCrowdSourcing
@@ -315,6 +314,7 @@ Public Class CCrowdSourcingList
       _index(item.CrowdId) = item
     End If
     MyBase.Add(item)
+    ResetIndexes()
   End Sub
 
   Public Overloads Sub Remove(ByVal item As CCrowdSourcing)
@@ -322,6 +322,19 @@ Public Class CCrowdSourcingList
       _index.Remove(item.CrowdId)
     End If
     MyBase.Remove(item)
+    ResetIndexes()
+  End Sub
+
+  ''' <summary>
+  ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+  ''' afresh from the current items on its next read.
+  ''' </summary>
+  Private Sub ResetIndexes()
+    m_ids = Nothing
+    _indexBySubmissionTypeId = Nothing
+    _indexByProductId = Nothing
+    _indexByLanguageId = Nothing
+    _indexByIsAccepted = Nothing
   End Sub
 
   Public Overloads Sub Add(ByVal itemsToAdd As IList(Of CCrowdSourcing))
@@ -401,8 +414,7 @@ Public Class CCrowdSourcingList
   Private ReadOnly Property IndexBySubmissionTypeId As Dictionary(Of Byte, CCrowdSourcingList)
     Get
       Dim thus As CCrowdSourcingList = Me
-      ' Grouped once on first use and reused after that. Add and Remove do not update the
-      ' groups, so they reflect the items at that time.
+      ' Grouped on first use and reused until Add or Remove drops the groups.
       If (_indexBySubmissionTypeId Is Nothing) Then
         Dim index As New Dictionary(Of Byte, CCrowdSourcingList)
         Dim list As CCrowdSourcingList = Nothing
@@ -442,7 +454,7 @@ Public Class CCrowdSourcingList
   Private ReadOnly Property IndexByProductId As Dictionary(Of Int32, CCrowdSourcingList)
     Get
       Dim thus As CCrowdSourcingList = Me
-      ' Grouped once on first use. Add and Remove do not update the groups.
+      ' Grouped on first use, and again after Add or Remove.
       If (_indexByProductId Is Nothing) Then
         Dim index As New Dictionary(Of Int32, CCrowdSourcingList)
         Dim list As CCrowdSourcingList = Nothing
@@ -482,7 +494,7 @@ Public Class CCrowdSourcingList
   Private ReadOnly Property IndexByLanguageId As Dictionary(Of Byte, CCrowdSourcingList)
     Get
       Dim thus As CCrowdSourcingList = Me
-      ' Grouped once on first use. Add and Remove do not update the groups.
+      ' Grouped on first use, and again after Add or Remove.
       If (_indexByLanguageId Is Nothing) Then
         Dim index As New Dictionary(Of Byte, CCrowdSourcingList)
         Dim list As CCrowdSourcingList = Nothing
@@ -521,7 +533,7 @@ Public Class CCrowdSourcingList
   Private ReadOnly Property IndexByIsAccepted As Dictionary(Of Boolean, CCrowdSourcingList)
     Get
       Dim thus As CCrowdSourcingList = Me
-      ' Grouped once on first use. Add and Remove do not update the groups.
+      ' Grouped on first use, and again after Add or Remove.
       If (_indexByIsAccepted Is Nothing) Then
         Dim index As New Dictionary(Of Boolean, CCrowdSourcingList)
         Dim list As CCrowdSourcingList = Nothing

@@ -229,7 +229,7 @@ Public Class CCustomerList
 
 	Private m_ids As List(Of System.Int32)
 	''' <summary>
-	''' Computed once on first read, so later Add or Remove calls do not change the cached ids.
+	''' Computed on first read and cached until Add or Remove drops the cached ids.
 	''' </summary>
 	Public ReadOnly Property Ids() As List(Of System.Int32)
 		Get
@@ -268,6 +268,7 @@ Public Class CCustomerList
 			End If
 		End If
 		MyBase.Add(item)
+		ResetIndexes()
 	End Sub
 	Public Shadows Sub Remove(ByVal item As CCustomer)
 		If Not IsNothing(_index) Then
@@ -276,6 +277,16 @@ Public Class CCustomerList
 			End If
 		End If
 		MyBase.Remove(item)
+		ResetIndexes()
+	End Sub
+
+	''' <summary>
+	''' Add and Remove drop the id list and the lookups built from the items, so each is built
+	''' afresh from the current items on its next read.
+	''' </summary>
+	Private Sub ResetIndexes()
+		m_ids = Nothing
+		_indexBySendMeNewsletter = Nothing
 	End Sub
 
 	Public Shadows Sub Add(ByVal itemsToAdd As System.Collections.Generic.IList(Of CCustomer))
@@ -333,7 +344,7 @@ Public Class CCustomerList
 		Return retval
 	End Function
 	''' <summary>
-	''' Built once from the current items. Items added later do not appear in these sublists.
+	''' Built from the current items, and again after Add or Remove.
 	''' </summary>
 	Private ReadOnly Property IndexBySendMeNewsletter() As Dictionary(Of Boolean, CCustomerList)
 		Get

@@ -330,6 +330,7 @@ Public Class CEmailTemplateList
       End If
     End If
     MyBase.Add(item)
+    ResetIndexes()
   End Sub
 
   '<gendoc>
@@ -342,6 +343,18 @@ Public Class CEmailTemplateList
       End If
     End If
     MyBase.Remove(item)
+    ResetIndexes()
+  End Sub
+
+  ''' <summary>
+  ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+  ''' afresh from the current items on its next read.
+  ''' </summary>
+  Private Sub ResetIndexes()
+    m_ids = Nothing
+    _indexByProductTypeId = Nothing
+    _indexByHasSubject = Nothing
+    _indexByIsHtml = Nothing
   End Sub
 
   '<gendoc>
@@ -420,7 +433,7 @@ Public Class CEmailTemplateList
     Get
       Dim source As CEmailTemplateList = Me
 
-      ' Built once from the current contents and then kept for later calls.
+      ' Built from the current contents and then kept for later calls until Add or Remove.
       If IsNothing(_indexByProductTypeId) Then
         Dim relationship As New Dictionary(Of Integer, CEmailTemplateList)
 

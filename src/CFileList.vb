@@ -11,7 +11,7 @@ Public Class CFileList
 #Region " Friend "
 
     ''' <summary>
-    ''' Serialized with the list; once built it is returned as is.
+    ''' Serialized with the list; once built it is returned as is until Add or Remove.
     ''' </summary>
     Private m_ids As List(Of Integer)
 
@@ -430,6 +430,7 @@ Public Class CFileList
             End If
         End If
         MyBase.Add(item)
+        ResetIndexes()
     End Sub
 
     Public Overloads Sub Remove(ByVal item As CFile)
@@ -439,6 +440,16 @@ Public Class CFileList
             End If
         End If
         MyBase.Remove(item)
+        ResetIndexes()
+    End Sub
+
+    ''' <summary>
+    ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+    ''' afresh from the current items on its next read.
+    ''' </summary>
+    Private Sub ResetIndexes()
+        m_ids = Nothing
+        _indexByProductId = Nothing
     End Sub
 
     Public Overloads Sub Add(ByVal itemsToAdd As IList(Of CFile))
@@ -509,7 +520,8 @@ Public Class CFileList
     ''' <remarks></remarks>
     Private ReadOnly Property IndexByProductId() As Dictionary(Of Integer, CFileList)
         Get
-            ' The grouping is built once; items in each group keep their order in this list.
+            ' The grouping is built on first use and after Add or Remove; items in each group keep
+            ' their order in this list.
             If IsNothing(_indexByProductId) Then
                 Dim index As New Dictionary(Of Integer, CFileList)
                 Dim itemsFound As CFileList = Nothing

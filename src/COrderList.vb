@@ -450,8 +450,7 @@ Public Class COrderList
 
     Public ReadOnly Property Ids() As List(Of Integer)
         Get
-            ' The ids are gathered on first use and kept. Later Add or Remove calls do not
-            ' rebuild them.
+            ' The ids are gathered on first use and kept until Add or Remove drops them.
             If m_ids Is Nothing Then
                 Dim values As New List(Of Integer)(Me.Count)
                 For Each item As COrder In Me
@@ -486,6 +485,7 @@ Public Class COrderList
             If Not _index.ContainsKey(item.OrderId) Then _index(item.OrderId) = item
         End If
         MyBase.Add(item)
+        ResetIndexes()
     End Sub
 
     Public Overloads Sub Remove(ByVal item As COrder)
@@ -494,6 +494,18 @@ Public Class COrderList
         End If
         ' MyBase.Remove removes only the first item equal to item.
         MyBase.Remove(item)
+        ResetIndexes()
+    End Sub
+
+    ''' <summary>
+    ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+    ''' afresh from the current items on its next read.
+    ''' </summary>
+    Private Sub ResetIndexes()
+        m_ids = Nothing
+        _indexByProductId = Nothing
+        _indexByCustomerId = Nothing
+        _indexByIsPaid = Nothing
     End Sub
 
     Public Overloads Sub Add(ByVal itemsToAdd As IList(Of COrder))
@@ -554,7 +566,8 @@ Public Class COrderList
 
     Private ReadOnly Property IndexByProductId() As Dictionary(Of Integer, COrderList)
         Get
-            ' The grouping is built once, from the items present on first use.
+            ' The grouping is built from the items present on first use, and again after Add or
+            ' Remove.
             If IsNothing(_indexByProductId) Then
                 Dim result As New Dictionary(Of Integer, COrderList)
                 Dim tmpList As COrderList = Nothing

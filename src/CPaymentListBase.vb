@@ -239,7 +239,7 @@ Partial Public Class CPaymentList
 
   Public ReadOnly Property Ids() As List(Of Integer)
     Get
-      ' Built on first read from the items present then, and returned as is on later reads.
+      ' Built on first read from the items present then, and returned as is until Add or Remove.
       If m_ids Is Nothing Then
         m_ids = New List(Of Integer)(Me.Count)
         For Each obj As CPayment In Me
@@ -277,6 +277,7 @@ Partial Public Class CPaymentList
       End If
     End If
     MyBase.Add(item)
+    ResetIndexes()
   End Sub
 
   ''' <summary>
@@ -290,6 +291,17 @@ Partial Public Class CPaymentList
       _index.Remove(item.PaymentId)
     End If
     MyBase.Remove(item)
+    ResetIndexes()
+  End Sub
+
+  ''' <summary>
+  ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+  ''' afresh from the current items on its next read.
+  ''' </summary>
+  Private Sub ResetIndexes()
+    m_ids = Nothing
+    _indexByOrderId = Nothing
+    _indexByIsOk = Nothing
   End Sub
 
   ''' <summary>
@@ -363,7 +375,7 @@ Partial Public Class CPaymentList
 
   Private ReadOnly Property IndexByOrderId() As Dictionary(Of Integer, CPaymentList)
     Get
-      ' Built once on first use from the items present then; Add and Remove do not update it.
+      ' Built on first use from the items present then, and again after Add or Remove.
       If IsNothing(_indexByOrderId) Then
         Dim tmp As New Dictionary(Of Integer, CPaymentList)
         Dim list As CPaymentList = Nothing
@@ -400,7 +412,7 @@ Partial Public Class CPaymentList
 
   Private ReadOnly Property IndexByIsOk() As Dictionary(Of Boolean, CPaymentList)
     Get
-      ' Built once on first use, like IndexByOrderId, and holds at most two entries.
+      ' Built on first use, like IndexByOrderId, and holds at most two entries.
       If IsNothing(_indexByIsOk) Then
         Dim tmp As New Dictionary(Of Boolean, CPaymentList)
         Dim list As CPaymentList = Nothing

@@ -6,7 +6,7 @@ Imports Framework
 ''' <summary>
 ''' List of products with lazy lookup indexes by id, type, language, parent, button, active and free
 ''' flags. The id index is rebuilt whenever its count no longer matches the list. The other indexes
-''' are built once on first use and are not updated by later Add or Remove calls.
+''' are built on first use and built again after Add or Remove.
 ''' </summary>
 <Serializable(), CLSCompliant(True)> Public Class CProductList
     Inherits List(Of CProduct)
@@ -299,7 +299,7 @@ Imports Framework
         dataSrc.BulkDelete(Me, txIsolationLevel)
     End Sub
     ''' <summary>
-    ''' Computed once and cached; later Add or Remove calls do not change the returned list.
+    ''' Computed once and cached until Add or Remove drops it.
     ''' </summary>
     Public ReadOnly Property Ids() As List(Of Integer)
         Get
@@ -331,12 +331,28 @@ Imports Framework
             If Not _index.ContainsKey(item.ProductId) Then _index(item.ProductId) = item
         End If
         MyBase.Add(item)
+        ResetIndexes()
     End Sub
     Public Overloads Sub Remove(ByVal item As CProduct)
         If Not IsNothing(_index) Then
             If _index.ContainsKey(item.ProductId) Then _index.Remove(item.ProductId)
         End If
         MyBase.Remove(item)
+        ResetIndexes()
+    End Sub
+
+    ''' <summary>
+    ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+    ''' afresh from the current items on its next read.
+    ''' </summary>
+    Private Sub ResetIndexes()
+        m_ids = Nothing
+        _indexByTypeId = Nothing
+        _indexByLanguageId = Nothing
+        _indexByBelongsToProductId = Nothing
+        _indexByPaypalButtonId = Nothing
+        _indexByIsActive = Nothing
+        _indexByIsFree = Nothing
     End Sub
     Public Overloads Sub Add(ByVal itemsToAdd As IList(Of CProduct))
         For Each item As CProduct In itemsToAdd

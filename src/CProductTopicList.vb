@@ -29,15 +29,17 @@ Public Class CProductTopicList
             If (m_products Is Nothing) Then
                 SyncLock Me
                     If (m_products Is Nothing) Then
-                        m_products = New Global.SchemaWelreVo.CProductList(Me.Count)
+                        ' Filled and sorted before it is stored, so no reader sees a part-built list.
+                        Dim result As New Global.SchemaWelreVo.CProductList(Me.Count)
                         For Each item As CProductTopic In Me
                             If (IsNothing(item.Product)) Then
                                 ' skip nothing
                             Else
-                                m_products.Add(item.Product)
+                                result.Add(item.Product)
                             End If
                         Next
-                        m_products.Sort()
+                        result.Sort()
+                        m_products = result
                     End If
                 End SyncLock
             End If
@@ -76,15 +78,17 @@ Public Class CProductTopicList
             If (m_topics Is Nothing) Then
                 SyncLock Me
                     If (m_topics Is Nothing) Then
-                        m_topics = New Global.SchemaWelreVo.CTopicList(Me.Count)
+                        ' Filled and sorted before it is stored, so no reader sees a part-built list.
+                        Dim result As New Global.SchemaWelreVo.CTopicList(Me.Count)
                         For Each item As CProductTopic In Me
                             If (IsNothing(item.Topic)) Then
                                 ' skip nothing
                             Else
-                                m_topics.Add(item.Topic)
+                                result.Add(item.Topic)
                             End If
                         Next
-                        m_topics.Sort()
+                        result.Sort()
+                        m_topics = result
                     End If
                 End SyncLock
             End If
@@ -122,10 +126,11 @@ Public Class CProductTopicList
             If (IsNothing(m_productIds)) Then
                 SyncLock Me
                     If (IsNothing(m_productIds)) Then
-                        m_productIds = New System.Collections.Generic.List(Of Integer)(Me.Count)
+                        Dim result As New System.Collections.Generic.List(Of Integer)(Me.Count)
                         For Each item As SchemaWelreVo.CProductTopic In Me
-                            m_productIds.Add(item.PTProductId)
+                            result.Add(item.PTProductId)
                         Next
+                        m_productIds = result
                     End If
                 End SyncLock
             End If
@@ -143,10 +148,11 @@ Public Class CProductTopicList
             If (IsNothing(m_topicIds)) Then
                 SyncLock Me
                     If (IsNothing(m_topicIds)) Then
-                        m_topicIds = New System.Collections.Generic.List(Of Integer)(Me.Count)
+                        Dim result As New System.Collections.Generic.List(Of Integer)(Me.Count)
                         For Each item As SchemaWelreVo.CProductTopic In Me
-                            m_topicIds.Add(item.PTTopicId)
+                            result.Add(item.PTTopicId)
                         Next
+                        m_topicIds = result
                     End If
                 End SyncLock
             End If
@@ -388,6 +394,7 @@ Public Class CProductTopicList
             End If
         End If
         MyBase.Add(item)
+        ResetIndexes()
     End Sub
     Public Overloads Sub Remove(ByVal item As CProductTopic)
         Dim itemKey As String
@@ -398,6 +405,20 @@ Public Class CProductTopicList
             End If
         End If
         MyBase.Remove(item)
+        ResetIndexes()
+    End Sub
+
+    ''' <summary>
+    ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+    ''' afresh from the current items on its next read.
+    ''' </summary>
+    Private Sub ResetIndexes()
+        m_products = Nothing
+        m_topics = Nothing
+        m_productIds = Nothing
+        m_topicIds = Nothing
+        _indexByProductId = Nothing
+        _indexByTopicId = Nothing
     End Sub
 
 #End Region
@@ -482,8 +503,8 @@ Public Class CProductTopicList
     <NonSerialized()> _
     Private _indexByProductId As Dictionary(Of Integer, CProductTopicList)
     ''' <summary>
-    ''' Built once on first use and kept, so unlike Index it does not follow later changes to the
-    ''' list.
+    ''' Built on first use and kept until Add or Remove drops it, so unlike Index it does not follow
+    ''' changes made through the base List methods.
     ''' </summary>
     Private ReadOnly Property IndexByProductId() As Dictionary(Of Integer, CProductTopicList)
         Get

@@ -288,6 +288,7 @@ Public Class CProductTypeList
       End If
     End If
     MyBase.Add(item)
+    ResetIndexes()
   End Sub
   Public Overloads Sub Remove(ByVal item As CProductType)
     If Not IsNothing(_index) Then
@@ -296,6 +297,17 @@ Public Class CProductTypeList
       End If
     End If
     MyBase.Remove(item)
+    ResetIndexes()
+  End Sub
+
+  ''' <summary>
+  ''' Add and Remove drop the name and id lists and the lookup built from the items, so each is built
+  ''' afresh from the current items on its next read.
+  ''' </summary>
+  Private Sub ResetIndexes()
+    m_names = Nothing
+    m_ids = Nothing
+    _indexByIsSet = Nothing
   End Sub
   Public Overloads Sub Add(ByVal itemsToAdd As IList(Of CProductType))
     For Each item As CProductType In itemsToAdd
@@ -353,8 +365,7 @@ Public Class CProductTypeList
     Return _return
   End Function
   ''' <summary>
-  ''' The index is built once from the current items. Later Add or Remove calls do not change its
-  ''' groups.
+  ''' The index is built from the current items, and again after Add or Remove.
   ''' </summary>
   Private ReadOnly Property IndexByIsSet() As Dictionary(Of Boolean, CProductTypeList)
     Get

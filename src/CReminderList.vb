@@ -305,7 +305,7 @@ Public Class CReminderList
     Private m_ids As List(Of Integer)
     Public ReadOnly Property Ids() As List(Of Integer)
         Get
-            ' Built on first read and returned as is afterwards.
+            ' Built on first read and returned as is until Add or Remove.
             If m_ids Is Nothing Then
                 Dim objList As CReminderList = Me
                 Dim lstResult As System.Collections.Generic.List(Of Integer) _
@@ -344,6 +344,7 @@ Public Class CReminderList
             End If
         End If
         MyBase.Add(item)
+        ResetIndexes()
     End Sub
 
     Public Shadows Sub Remove(ByVal item As CReminder)
@@ -353,6 +354,16 @@ Public Class CReminderList
             End If
         End If
         MyBase.Remove(item)
+        ResetIndexes()
+    End Sub
+
+    ''' <summary>
+    ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+    ''' afresh from the current items on its next read.
+    ''' </summary>
+    Private Sub ResetIndexes()
+        m_ids = Nothing
+        _indexByOrderId = Nothing
     End Sub
 
     Public Shadows Sub Add(ByVal itemsToAdd As System.Collections.Generic.IList(Of CReminder))

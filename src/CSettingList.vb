@@ -237,7 +237,7 @@ Public Class CSettingList
 
 #Region " Ids "
 	''' <summary>
-	''' Built on first read and kept; later Add or Remove calls don't refresh it.
+	''' Built on first read and kept until Add or Remove drops it.
 	''' </summary>
 	Public ReadOnly Property Ids() As List(Of Integer)
 		Get
@@ -278,6 +278,7 @@ Public Class CSettingList
       End If
     End If
     MyBase.Add(item)
+    ResetIndexes()
   End Sub
   Public Overloads Sub Remove(ByVal item As CSetting)
     If Not IsNothing(_index) Then
@@ -286,6 +287,16 @@ Public Class CSettingList
       End If
     End If
     MyBase.Remove(item)
+    ResetIndexes()
+  End Sub
+
+  ''' <summary>
+  ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+  ''' afresh from the current items on its next read.
+  ''' </summary>
+  Private Sub ResetIndexes()
+    m_ids = Nothing
+    _indexByTypeId = Nothing
   End Sub
   Public Overloads Sub Add(ByVal itemsToAdd As IList(Of CSetting))
     For Each obj As CSetting In itemsToAdd
@@ -401,7 +412,7 @@ Public Class CSettingList
 		Return ret
 	End Function
 	''' <summary>
-	''' Built once and never rebuilt, so items added afterwards are not grouped.
+	''' Built on first use, and again after Add or Remove.
 	''' </summary>
 	Private ReadOnly Property IndexByTypeId() As System.Collections.Generic.Dictionary(Of Byte, CSettingList)
 		Get

@@ -304,6 +304,7 @@ Public Class CSubmissionTypeList
             End If
         End If
         MyBase.Add(item)
+        ResetIndexes()
     End Sub
 
     Public Overloads Sub Remove(ByVal item As CSubmissionType)
@@ -315,6 +316,16 @@ Public Class CSubmissionTypeList
             End If
         End If
         MyBase.Remove(item)
+        ResetIndexes()
+    End Sub
+
+    ''' <summary>
+    ''' Add and Remove drop the id list and the lookups built from the items, so each is built
+    ''' afresh from the current items on its next read.
+    ''' </summary>
+    Private Sub ResetIndexes()
+        m_ids = Nothing
+        _indexByAllowUpload = Nothing
     End Sub
 
     Public Overloads Sub Add(ByVal itemsToAdd As System.Collections.Generic.IList(Of CSubmissionType))

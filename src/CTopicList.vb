@@ -36,7 +36,7 @@ Imports System.IO
   Public ReadOnly Property Names() As List(Of String)
     Get
       Dim list As CTopicList = Me
-      ' Built once on first read; later Add or Remove calls do not rebuild it.
+      ' Built on first read, and again after Add or Remove.
       If IsNothing(m_names) Then
         Dim result As New List(Of String)(list.Count)
         For Each obj As CTopic In list
@@ -301,7 +301,7 @@ Imports System.IO
   Public ReadOnly Property Ids() As List(Of Int32)
     Get
       Dim list As CTopicList = Me
-      ' Cached on first read like Names; later changes to the list are not reflected.
+      ' Cached on first read like Names, until Add or Remove.
       If m_ids Is Nothing Then
         Dim result As New List(Of Int32)(list.Count)
         For Each obj As CTopic In list
@@ -335,6 +335,7 @@ Imports System.IO
       End If
     End If
     MyBase.Add(item)
+    ResetIndexes()
   End Sub
 
   Public Overloads Sub Remove(ByVal item As CTopic)
@@ -346,6 +347,16 @@ Imports System.IO
       End If
     End If
     MyBase.Remove(item)
+    ResetIndexes()
+  End Sub
+
+  ''' <summary>
+  ''' Add and Remove drop the name and id lists, so each is built
+  ''' afresh from the current items on its next read.
+  ''' </summary>
+  Private Sub ResetIndexes()
+    m_names = Nothing
+    m_ids = Nothing
   End Sub
 
   Public Overloads Sub Add(ByVal itemsToAdd As IList(Of CTopic))

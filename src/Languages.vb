@@ -1248,6 +1248,7 @@ Public Class CLanguageList
 			End If
 		End If
 		MyBase.Add(item)
+		ResetIndexes()
 	End Sub
 
 	''' <summary>
@@ -1261,6 +1262,15 @@ Public Class CLanguageList
 			End If
 		End If
 		MyBase.Remove(item)
+		ResetIndexes()
+	End Sub
+
+	''' <summary>
+	''' Add and Remove drop the id list, so it is built
+	''' afresh from the current items on its next read.
+	''' </summary>
+	Private Sub ResetIndexes()
+		m_ids = Nothing
 	End Sub
 
 	''' <summary>

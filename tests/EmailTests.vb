@@ -193,6 +193,16 @@ Public Class EmailTests
         Assert.Empty(all.GetByProductTypeId(9))
         Assert.Equal({11, 51}, all.GetByHasSubject(True).Ids)
         Assert.Equal({51}, all.GetByIsHtml(False).Ids)
+
+        ' An Add after the lookups shows in the next ones.
+        Dim copy As New CEmailTemplateList(all)
+        Assert.Equal(3, copy.Ids.Count)
+        Assert.Equal(2, copy.GetByProductTypeId(2).Count)
+        Dim extra As New CEmailTemplate()
+        extra.TemplateProductTypeId = 2
+        copy.Add(extra)
+        Assert.Equal(4, copy.Ids.Count)
+        Assert.Equal(3, copy.GetByProductTypeId(2).Count)
     End Sub
 
     <Fact>
