@@ -92,9 +92,8 @@ Partial Public Class CReminder
          ' Both Nothing and an empty array read as String.Empty, so callers never need a null
          ' check on the message.
          If IsNothing(ReminderMessageHtmlGz) OrElse ReminderMessageHtmlGz.Length = 0 Then Return String.Empty
-         ' ASCII decoding turns any byte above 127 into "?", so the text comes back exactly only
-         ' if it was written through this setter or was pure ASCII.
-         Return System.Text.Encoding.ASCII.GetString(CBinary.Unzip(ReminderMessageHtmlGz))
+         ' UTF-8, which reads text stored as plain ASCII the same way.
+         Return System.Text.Encoding.UTF8.GetString(CBinary.Unzip(ReminderMessageHtmlGz))
       End Get
       Set(ByVal value As String)
          ' Null and empty both store a zero-length array rather than Nothing. The getter treats
@@ -102,9 +101,8 @@ Partial Public Class CReminder
          If System.String.IsNullOrEmpty(value) Then
             ReminderMessageHtmlGz = New Byte() {}
          Else
-            ' Encoding.ASCII replaces every non-ASCII character with "?" before zipping, so
-            ' accented letters in the HTML do not survive a round trip.
-            ReminderMessageHtmlGz = CBinary.Zip(System.Text.Encoding.ASCII.GetBytes(value))
+            ' Stored as UTF-8, so accented letters in the HTML survive a round trip.
+            ReminderMessageHtmlGz = CBinary.Zip(System.Text.Encoding.UTF8.GetBytes(value))
          End If
       End Set
    End Property

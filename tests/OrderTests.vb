@@ -54,7 +54,7 @@ Public Class OrderTests
         NewPayment(o1, 20.5D, 1.25D, True, "txn_id=TX1&first_name=Ann&last_name=Lee&item_name=Healing")
         NewPayment(o1, 5D, 0D, False, "txn_id=TX2&first_name=Ann&last_name=Lee&item_name=Healing")
         NewPayment(o3, 10.25D, 0.5D, True, "txn_id=TX3&first_name=Robert&last_name=Tan&item_name=Healing")
-        NewReminder(o2, "<p>Please pay</p>")
+        NewReminder(o2, "<p>Please pay, René</p>")
     End Sub
 
     Private Shared Function OrderIds(ByVal list As COrderList) As Integer()
@@ -226,7 +226,7 @@ Public Class OrderTests
         MakeShop()
         Dim r2 As CReminder = NewReminder(o3, "")
         Dim r1 As New CReminder(New CReminder().SelectByOrderIds(New List(Of Integer) From {o2.OrderId}).Single().ReminderId)
-        Assert.Equal("<p>Please pay</p>", r1.ReminderMessage)
+        Assert.Equal("<p>Please pay, René</p>", r1.ReminderMessage)
         Assert.Equal("1F8B", CStr(Scalar("SELECT hex(substr(ReminderMessageHtmlGz, 1, 2)) FROM tblMcm_Reminders WHERE ReminderId=" & r1.ReminderId)))
         Assert.Equal("Prayer Manual", r1.ProductName)
         Assert.Equal(ann.CustomerId, r1.OrderCustomerId)
