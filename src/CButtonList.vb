@@ -106,9 +106,9 @@ Public Class CButtonList
 
     Public Sub ExportToCsv(ByVal filePath As String)
         ' An existing file at filePath is overwritten.
-        Dim sw As StreamWriter = New StreamWriter(filePath)
-        ExportToCsv(sw)
-        sw.Close()
+        Using sw As StreamWriter = New StreamWriter(filePath)
+            ExportToCsv(sw)
+        End Using
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As StreamWriter)

@@ -190,9 +190,9 @@ Public Class CCrowdSourcingList
 
     Public Sub ExportToCsv(ByVal filePath As String)
       ' Creates the file or overwrites an existing one.
-      Dim sw As New IO.StreamWriter(filePath)
-      ExportToCsv(sw)
-      sw.Close()
+      Using sw As New IO.StreamWriter(filePath)
+        ExportToCsv(sw)
+      End Using
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As IO.StreamWriter)

@@ -81,9 +81,9 @@ Public Class CCustomerList
 		response.End()
 	End Sub
 	Public Sub ExportToCsv(ByVal filePath As String)
-		Dim sw As StreamWriter = New StreamWriter(filePath)
-		Me.ExportToCsv(sw)
-		sw.Close()
+		Using sw As StreamWriter = New StreamWriter(filePath)
+			Me.ExportToCsv(sw)
+		End Using
 	End Sub
 	Protected Sub ExportToCsv(ByVal sw As StreamWriter)
 		Dim source As CCustomerList = Me

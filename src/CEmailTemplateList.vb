@@ -109,9 +109,9 @@ Public Class CEmailTemplateList
 		End Sub
 
 		Public Shadows Sub ExportToCsv(ByVal filePath As String)
-			Dim sw As New System.IO.StreamWriter(filePath)
-			ExportToCsv(sw)
-			sw.Close()
+			Using sw As New System.IO.StreamWriter(filePath)
+				ExportToCsv(sw)
+			End Using
 		End Sub
 
 		Protected Shadows Sub ExportToCsv(ByVal sw As System.IO.StreamWriter)

@@ -222,9 +222,9 @@ Public Class CFileList
         response.End()
     End Sub
     Public Sub ExportToCsv(ByVal filePath As String)
-        Dim sw As New System.IO.StreamWriter(filePath)
-        ExportToCsv(sw)
-        sw.Close()
+        Using sw As New System.IO.StreamWriter(filePath)
+            ExportToCsv(sw)
+        End Using
     End Sub
     Protected Sub ExportToCsv(ByVal sw As System.IO.StreamWriter)
         Dim columnNames() As String = _

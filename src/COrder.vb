@@ -366,15 +366,16 @@ Partial Public Class COrder
 
             End With
             ' send
-            With New System.Net.Mail.SmtpClient
-                .Send(msg)
-
-            End With
+            Using client As New System.Net.Mail.SmtpClient
+                client.Send(msg)
+            End Using
 
         Catch ex As Exception
             ' A failed send is logged with the address and name and swallowed; the caller
             ' still gets the saved order.
             CAudit_Error.Log(ex, email, name)
+        Finally
+            msg.Dispose()
         End Try
 
         Return ord

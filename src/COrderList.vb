@@ -154,10 +154,10 @@ Public Class COrderList
 
     Public Sub ExportToCsv(ByVal filePath As String)
         ' Any existing file at filePath is overwritten.
-        Dim sw As New IO.StreamWriter(filePath)
-        Me.ExportToCsv(sw)
-        ' Close flushes the buffered CSV text to the file.
-        sw.Close()
+        Using sw As New IO.StreamWriter(filePath)
+            Me.ExportToCsv(sw)
+            ' End Using closes the writer, which flushes the buffered CSV text to the file.
+        End Using
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As IO.StreamWriter)

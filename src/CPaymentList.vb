@@ -140,9 +140,9 @@ Partial Public Class CPaymentList
 
   Public Sub ExportToCsv(ByVal filePath As String)
     ' An existing file at this path is overwritten.
-    Dim sw As New StreamWriter(filePath)
-    ExportToCsv(sw)
-    sw.Close()
+    Using sw As New StreamWriter(filePath)
+      ExportToCsv(sw)
+    End Using
   End Sub
 
 

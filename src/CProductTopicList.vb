@@ -213,9 +213,9 @@ Public Class CProductTopicList
     End Sub
 
     Public Shadows Sub ExportToCsv(ByVal filePath As String)
-        Dim sw As New System.IO.StreamWriter(filePath)
-        ExportToCsv(sw)
-        sw.Close()
+        Using sw As New System.IO.StreamWriter(filePath)
+            ExportToCsv(sw)
+        End Using
     End Sub
 
     Protected Shadows Sub ExportToCsv(ByVal sw As System.IO.StreamWriter)

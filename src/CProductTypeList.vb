@@ -120,9 +120,9 @@ Public Class CProductTypeList
   End Sub
   Public Sub ExportToCsv(ByVal filePath As String)
     ' An existing file at this path is overwritten.
-    Dim sr As New StreamWriter((filePath))
-    ExportToCsv(sr)
-    sr.Close()
+    Using sr As New StreamWriter((filePath))
+      ExportToCsv(sr)
+    End Using
   End Sub
   Protected Sub ExportToCsv(ByVal sw As StreamWriter)
     Dim this As CProductTypeList = Me

@@ -117,9 +117,9 @@ Public Class CReminderList
     End Sub
 
     Public Sub ExportToCsv(ByVal filePath As String)
-        Dim writer As StreamWriter = New StreamWriter(filePath)
-        ExportToCsv(writer)
-        writer.Close()
+        Using writer As StreamWriter = New StreamWriter(filePath)
+            ExportToCsv(writer)
+        End Using
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As StreamWriter)

@@ -97,9 +97,9 @@ Public Class CSettingList
 		response.End()
 	End Sub
 	Public Sub ExportToCsv(ByVal filePath As String)
-		Dim sw As New System.IO.StreamWriter(filePath)
-		Me.ExportToCsv(sw)
-		sw.Close()
+		Using sw As New System.IO.StreamWriter(filePath)
+			Me.ExportToCsv(sw)
+		End Using
 	End Sub
 	Protected Sub ExportToCsv(ByVal sw As System.IO.StreamWriter)
 		Dim list As CSettingList = Me

@@ -99,9 +99,9 @@ Public Class CSubmissionTypeList
 
     Public Sub ExportToCsv(ByVal filePath As String)
         ' Any existing file at this path is overwritten.
-        Dim sw As New System.IO.StreamWriter(filePath)
-        ExportToCsv(sw)
-        sw.Close()
+        Using sw As New System.IO.StreamWriter(filePath)
+            ExportToCsv(sw)
+        End Using
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As System.IO.StreamWriter)

@@ -132,9 +132,9 @@ Imports System.IO
   End Sub
 
   Public Sub ExportToCsv(ByVal filePath As String)
-    Dim sw As New StreamWriter(filePath)
-    ExportToCsv(sw)
-    sw.Close()
+    Using sw As New StreamWriter(filePath)
+      ExportToCsv(sw)
+    End Using
   End Sub
 
   Protected Sub ExportToCsv(ByVal sw As StreamWriter)

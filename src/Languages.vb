@@ -899,9 +899,9 @@ Public Class CLanguageList
 	''' </summary>
 	Public Sub ExportToCsv(ByVal filePath As String)
 		' This creates the file, or overwrites it if it already exists.
-		Dim l_sw As New StreamWriter(filePath)
-		ExportToCsv(l_sw)
-		l_sw.Close()
+		Using l_sw As New StreamWriter(filePath)
+			ExportToCsv(l_sw)
+		End Using
 	End Sub
 
 	Protected Sub ExportToCsv(ByVal sw As StreamWriter)
