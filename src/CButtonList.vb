@@ -359,11 +359,13 @@ Public Class CButtonList
                 If _index.Count = Count Then Return _index
             End If
 
-            _index = New Dictionary(Of Int32, CButton)(Count)
+            ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+            Dim result As New Dictionary(Of Int32, CButton)(Count)
             For Each obj As CButton In thisList
-                _index(obj.ButtonId) = obj
+                result(obj.ButtonId) = obj
             Next
 
+            _index = result
             Return _index
         End Get
     End Property

@@ -373,13 +373,15 @@ Public Class CCrowdSourcingList
         Return _index
       End If
 
-      _index = New Dictionary(Of Integer, CCrowdSourcing)(Me.Count)
+      ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+      Dim result As New Dictionary(Of Integer, CCrowdSourcing)(Me.Count)
 
       'build the index
       For Each obj As CCrowdSourcing In thus
-        _index(obj.CrowdId) = obj
+        result(obj.CrowdId) = obj
       Next
 
+      _index = result
       Return _index
     End Get
   End Property

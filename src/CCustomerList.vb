@@ -320,10 +320,12 @@ Public Class CCustomerList
 			If Not IsNothing(_index) Then
 				If _index.Count = Me.Count Then Return _index
 			End If
-			_index = New Dictionary(Of System.Int32, CCustomer)(Me.Count)
+			' Filled before it is stored, so a reader on another thread never sees a part-built index.
+			Dim result As New Dictionary(Of System.Int32, CCustomer)(Me.Count)
 			For Each item As CCustomer In Me
-				_index(item.CustomerId) = item
+				result(item.CustomerId) = item
 			Next
+			_index = result
 			Return _index
 		End Get
 	End Property

@@ -402,14 +402,16 @@ Public Class CEmailTemplateList
         End If
       End If
 
-      _index = New Dictionary(Of Integer, CEmailTemplate)(source.Count)
+      ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+      Dim result As New Dictionary(Of Integer, CEmailTemplate)(source.Count)
 
       For Each item As CEmailTemplate In source
         ' Indexer assignment, not Dictionary.Add, so a duplicate id overwrites instead of
         ' throwing.
-        _index(item.TemplateId) = item
+        result(item.TemplateId) = item
       Next
 
+      _index = result
       Return _index
     End Get
   End Property

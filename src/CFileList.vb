@@ -484,12 +484,14 @@ Public Class CFileList
             ' Return the existing index if it is in sync.
             If Not IsNothing(_index) AndAlso _index.Count = Me.Count Then Return _index
             ' Rebuild the index.
-            _index = New Dictionary(Of Integer, CFile)(Me.Count)
+            ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+            Dim result As New Dictionary(Of Integer, CFile)(Me.Count)
             For Each item As CFile In Me
                 ' On rebuild the last item with a given FileId wins, while Add keeps the first one
                 ' it indexed.
-                _index(item.FileId) = item
+                result(item.FileId) = item
             Next
+            _index = result
             Return _index
         End Get
     End Property

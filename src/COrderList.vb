@@ -537,12 +537,14 @@ Public Class COrderList
             ' overload below. If two orders share an OrderId, the counts never match, so the
             ' index is rebuilt on every lookup.
             If Not IsNothing(_index) AndAlso _index.Count = Me.Count Then Return _index
-            _index = New Dictionary(Of Integer, COrder)(Me.Count)
+            ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+            Dim result As New Dictionary(Of Integer, COrder)(Me.Count)
             For Each obj As COrder In Me
                 ' On a rebuild, a later item with a duplicate OrderId replaces the earlier one
                 ' in the index.
-                _index(obj.OrderId) = obj
+                result(obj.OrderId) = obj
             Next
+            _index = result
             Return _index
         End Get
     End Property

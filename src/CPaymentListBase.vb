@@ -350,10 +350,12 @@ Partial Public Class CPaymentList
       ' Reached when the index is missing or its size differs from the list. If two items share a
       ' PaymentId, the index holds fewer entries than the list, so it is rebuilt on each read and
       ' the later item wins.
-      _index = New Dictionary(Of Integer, CPayment)(Count)
+      ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+      Dim result As New Dictionary(Of Integer, CPayment)(Count)
       For Each obj As CPayment In Me
-        _index(obj.PaymentId) = obj
+        result(obj.PaymentId) = obj
       Next
+      _index = result
       Return _index
     End Get
   End Property

@@ -375,10 +375,12 @@ Imports Framework
             ' When ProductIds repeat, the rebuilt dictionary holds fewer entries than the list,
             ' the last duplicate wins, and this check rebuilds on every call.
             If Not IsNothing(_index) AndAlso _index.Count = Me.Count Then Return _index
-            _index = New Generic.Dictionary(Of Integer, CProduct)(Me.Count)
+            ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+            Dim result As New Generic.Dictionary(Of Integer, CProduct)(Me.Count)
             For Each item As CProduct In Me
-                _index(item.ProductId) = item
+                result(item.ProductId) = item
             Next
+            _index = result
             Return _index
         End Get
     End Property

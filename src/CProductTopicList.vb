@@ -475,10 +475,12 @@ Public Class CProductTopicList
             AndAlso _index.Count = Me.Count Then
                 Return _index
             End If
-            _index = New Dictionary(Of String, CProductTopic)(Me.Count)
+            ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+            Dim result As New Dictionary(Of String, CProductTopic)(Me.Count)
             For Each item As CProductTopic In Me
-                _index(CProductTopicList.Key(item.PTProductId, item.PTTopicId)) = item
+                result(CProductTopicList.Key(item.PTProductId, item.PTTopicId)) = item
             Next
+            _index = result
             Return _index
         End Get
     End Property

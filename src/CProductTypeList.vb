@@ -343,10 +343,12 @@ Public Class CProductTypeList
           Return _index
         End If
       End If
-      _index = New Dictionary(Of Byte, CProductType)(this.Count)
+      ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+      Dim result As New Dictionary(Of Byte, CProductType)(this.Count)
       For Each obj As CProductType In this
-        _index(obj.TypeId) = obj
+        result(obj.TypeId) = obj
       Next
+      _index = result
       Return _index
     End Get
   End Property

@@ -400,12 +400,14 @@ Public Class CReminderList
             ' it is rebuilt from scratch. Duplicate ids keep the dictionary smaller than the
             ' list, so every lookup then rebuilds it.
             If Not IsNothing(_index) AndAlso _index.Count = Me.Count Then Return _index
-            _index = New Dictionary(Of Integer, CReminder)(Me.Count)
+            ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+            Dim result As New Dictionary(Of Integer, CReminder)(Me.Count)
             Dim objList As CReminderList = Me
             For Each obj As CReminder In objList
                 ' When ids repeat, the record that comes later in the list wins.
-                _index(obj.ReminderId) = obj
+                result(obj.ReminderId) = obj
             Next
+            _index = result
             Return _index
         End Get
     End Property

@@ -386,10 +386,12 @@ Public Class CSettingList
 					Return _index
 				End If
 			End If
-			_index = New System.Collections.Generic.Dictionary(Of Integer, CSetting)(list.Count)
+			' Filled before it is stored, so a reader on another thread never sees a part-built index.
+			Dim result As New System.Collections.Generic.Dictionary(Of Integer, CSetting)(list.Count)
 			For Each obj As CSetting In list
-				_index(obj.SettingId) = obj
+				result(obj.SettingId) = obj
 			Next
+			_index = result
 			Return _index
 		End Get
 	End Property

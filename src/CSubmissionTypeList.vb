@@ -356,11 +356,13 @@ Public Class CSubmissionTypeList
                     Return _index
                 End If
             End If
-            _index = New Dictionary(Of Byte, CSubmissionType)(Me.Count)
+            ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+            Dim result As New Dictionary(Of Byte, CSubmissionType)(Me.Count)
             Dim list As CSubmissionTypeList = Me
             For Each item As CSubmissionType In list
-                _index.Item(item.SubmissionTypeId) = item
+                result.Item(item.SubmissionTypeId) = item
             Next
+            _index = result
             Return _index
         End Get
     End Property

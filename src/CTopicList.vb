@@ -384,10 +384,12 @@ Imports System.IO
       ' TopicIds the counts differ, so it is rebuilt on every lookup and the last duplicate wins.
       If Not IsNothing(_index) AndAlso _index.Count = Me.Count Then Return _index
 
-      _index = New Dictionary(Of Int32, CTopic)(list.Count)
+      ' Filled before it is stored, so a reader on another thread never sees a part-built index.
+      Dim result As New Dictionary(Of Int32, CTopic)(list.Count)
       For Each obj As CTopic In list
-        _index(obj.TopicId) = obj
+        result(obj.TopicId) = obj
       Next
+      _index = result
       Return _index
     End Get
   End Property

@@ -1334,13 +1334,15 @@ Public Class CLanguageList
 			End If
 
 			' if we made it here, then do a full update
-			m_index = New Dictionary(Of Byte, CLanguage)(Me.Count)
+			' Filled before it is stored, so a reader on another thread never sees a part-built index.
+			Dim result As New Dictionary(Of Byte, CLanguage)(Me.Count)
 			For Each obj As CLanguage In Me
 				' When ids repeat, the last item with that id wins here, whereas Add keeps the
 				' first one.
-				m_index(obj.LanguageId) = obj
+				result(obj.LanguageId) = obj
 			Next
 
+			m_index = result
 			Return m_index
 		End Get
 	End Property
