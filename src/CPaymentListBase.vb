@@ -241,10 +241,11 @@ Partial Public Class CPaymentList
     Get
       ' Built on first read from the items present then, and returned as is until Add or Remove.
       If m_ids Is Nothing Then
-        m_ids = New List(Of Integer)(Me.Count)
+        Dim result As New List(Of Integer)(Me.Count)
         For Each obj As CPayment In Me
-          m_ids.Add(obj.PaymentId)
+          result.Add(obj.PaymentId)
         Next
+        m_ids = result
       End If
       Return m_ids
     End Get

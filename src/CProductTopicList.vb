@@ -409,8 +409,8 @@ Public Class CProductTopicList
     End Sub
 
     ''' <summary>
-    ''' Add and Remove drop the id list and the lookups built from the items, so each is built
-    ''' afresh from the current items on its next read.
+    ''' Add and Remove drop the product and topic lists, their id lists and the lookups built from
+    ''' the items, so each is built afresh from the current items on its next read.
     ''' </summary>
     Private Sub ResetIndexes()
         m_products = Nothing
