@@ -2,7 +2,7 @@ Imports System.Xml.Linq
 Imports Framework
 Imports Xunit
 
-''' <summary>J17: the audit trail of audited entities in tblAudit (the error log is tested with the order e-mail).</summary>
+''' <summary>The audit trail of audited entities in tblAudit (the error log is tested with the order e-mail).</summary>
 Public Class AuditTests
     Inherits DbTest
 

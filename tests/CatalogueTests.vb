@@ -1,7 +1,7 @@
 Imports Framework
 Imports Xunit
 
-''' <summary>J2 products, J3 product types, J4 topics and links, J5 files.</summary>
+''' <summary>Products, product types, topics and links, files.</summary>
 Public Class CatalogueTests
     Inherits DbTest
 
@@ -29,7 +29,7 @@ Public Class CatalogueTests
         Return Convert.ToInt32(Scalar(sql))
     End Function
 
-    ' J2
+    ' Products
     <Fact>
     Public Sub ProductsAreSavedEditedAndLookedUpThroughTheCache()
         Dim gold As CButton = NewButton("Buy", "CODE30", 30D)
@@ -195,7 +195,7 @@ Public Class CatalogueTests
         Assert.Equal(3, Count("SELECT SUM(ProductBelongsToSortOrder) FROM tblSyravia_Products"))
     End Sub
 
-    ' J3
+    ' Product types
     <Fact>
     Public Sub ProductTypesAreListedWithNamesAndCounts()
         NewProduct("Talk 1", EProductType.AudioTrack)
@@ -249,7 +249,7 @@ Public Class CatalogueTests
         Assert.Equal("Manual (3)", CProductType.Cache.GetById(CByte(EProductType.Manual)).TypeNameAndCount)
     End Sub
 
-    ' J4
+    ' Topics
     <Fact>
     Public Sub TopicsAreLinkedToProductsAndCounted()
         Dim p1 As CProduct = NewProduct("Easter 2020", EProductType.ConferenceSet)
@@ -327,7 +327,7 @@ Public Class CatalogueTests
         Assert.Empty(lonely.RelatedProducts)
     End Sub
 
-    ' J5
+    ' Files
     <Fact>
     Public Sub FilesOfProductsAndSetsWithNamesSizesAndSearch()
         Dim conf As CProduct = NewProduct("Easter 2020", EProductType.ConferenceSet)

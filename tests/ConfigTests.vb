@@ -1,7 +1,7 @@
 Imports System.Net
 Imports Xunit
 
-''' <summary>J15: site and PayPal URLs from CConfig, with the settings in App.config.</summary>
+''' <summary>Site and PayPal URLs from CConfig, with the settings in App.config.</summary>
 Public Class ConfigTests
     Inherits DbTest
 

@@ -4,7 +4,7 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>
-''' J7 (COrder.Create sends the Download e-mail to the SMTP receiver) and J11 (e-mail templates).
+''' COrder.Create sending the Download e-mail to the SMTP receiver, and e-mail templates.
 ''' Each test makes the WebsitePath folder "site" with blank placeholder images and a product thumbnail.
 ''' </summary>
 Public Class EmailTests

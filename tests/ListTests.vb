@@ -3,7 +3,7 @@ Imports System.Web
 Imports Framework
 Imports Xunit
 
-''' <summary>J16: the operations every *List class offers, shown on CButtonList; CSV export for every list class.</summary>
+''' <summary>The operations every *List class offers, shown on CButtonList; CSV export for every list class.</summary>
 Public Class ListTests
     Inherits DbTest
 

@@ -2,7 +2,7 @@ Imports Framework
 Imports Xunit
 
 ''' <summary>
-''' Customers (J6), orders admin (J8), payments (J9) and reminders (J10). Orders are made as
+''' Customers, orders admin, payments and reminders. Orders are made as
 ''' COrder.Create makes them, without its e-mail: customer and product set, then saved.
 ''' </summary>
 Public Class OrderTests

@@ -1,7 +1,7 @@
 Imports Framework
 Imports Xunit
 
-''' <summary>J12 settings, J13 crowd-sourcing with submission types, J14 languages.</summary>
+''' <summary>Settings, crowd-sourcing with submission types, languages.</summary>
 Public Class SettingsCrowdLanguageTests
     Inherits DbTest
 
@@ -17,7 +17,7 @@ Public Class SettingsCrowdLanguageTests
         Return list.Select(Function(s) s.SettingName).ToArray()
     End Function
 
-    ' ---- J12 Settings ----
+    ' ---- Settings ----
 
     <Fact>
     Public Sub SettingsKeepTypedValuesAndShowAValueLabel()
@@ -114,7 +114,7 @@ Public Class SettingsCrowdLanguageTests
         Assert.Equal(11L, Scalar("SELECT SettingInteger FROM tblMcm_Settings WHERE SettingId=7"))
     End Sub
 
-    ' ---- J13 Crowd-sourcing ----
+    ' ---- Crowd-sourcing ----
 
     Private Shared Function Submit(ByVal type As ESubmissionType, ByVal product As CProduct, ByVal language As ELanguage, ByVal name As String, Optional ByVal fileName As String = "") As CCrowdSourcing
         Dim c As New CCrowdSourcing()
@@ -182,7 +182,7 @@ Public Class SettingsCrowdLanguageTests
         Assert.Equal(0, CSubmissionType.Cache.GetById(CByte(ESubmissionType.Testimony)).SubmissionCount)
     End Sub
 
-    ' ---- J14 Languages ----
+    ' ---- Languages ----
 
     <Fact>
     Public Sub LanguagesListTheirProductsWithCounts()
