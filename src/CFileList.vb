@@ -466,7 +466,7 @@ Public Class CFileList
 
 #End Region
 
-#Region " Get Product By Keys "
+#Region " Get File By Keys "
 
     Public Function GetById(ByVal fileId As Integer) As CFile
         GetById = Nothing

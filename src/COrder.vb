@@ -69,7 +69,7 @@ Partial Public Class COrder
             Else
                 ' Int32.MinValue is this class's "unset" id; the copied name and email keep
                 ' their old values.
-                m_OrderCustomerId = Int32.MinValue
+                m_orderCustomerId = Int32.MinValue
             End If
 
         End Set
@@ -288,10 +288,10 @@ Partial Public Class COrder
     Public Function Clone(ByVal target As CDataSrc, ByVal txOrNull As IDbTransaction) As COrder
 
         ' clone order as a new one
-        Dim neu As New COrder(Me, target)
-        neu.Save(txOrNull)
+        Dim copy As New COrder(Me, target)
+        copy.Save(txOrNull)
 
-        Return neu
+        Return copy
 
     End Function
 
@@ -344,7 +344,7 @@ Partial Public Class COrder
         ord.Save()
 
         ' create the download link email
-        Dim tem As CEmailTemplate = CEmailTemplate.Get(EEmailTemplate.Download)
+        Dim template As CEmailTemplate = CEmailTemplate.Get(EEmailTemplate.Download)
         Dim msg As New System.Net.Mail.MailMessage
 
         ' send the email
@@ -356,10 +356,10 @@ Partial Public Class COrder
                 .To.Add(New System.Net.Mail.MailAddress(email, name))
 
                 ' subject
-                .Subject = tem.ProcessSubject(ord.Product, ord.Customer)
+                .Subject = template.ProcessSubject(ord.Product, ord.Customer)
 
                 ' body
-                .Body = tem.Process(ord, msg, Nothing)
+                .Body = template.Process(ord, msg, Nothing)
 
                 ' reply to
                 .ReplyToList.Add(New System.Net.Mail.MailAddress("office@outreach.example", "Outreach Office"))

@@ -331,8 +331,7 @@ Public Class COrderList
         ' The comparer receives the original list, and the copy is what gets sorted.
         Dim result As New COrderList(Me)
         If Me.Count = 0 Then Return result
-        ' The list is copied first, so sorting never reorders this list. The copy also shares
-        ' this list's index dictionary instance.
+        ' The list is copied first, so sorting never reorders this list.
         result.Sort(New COrderList_SortBy(propertyName, descending, Me))
         Return result
 
@@ -534,7 +533,7 @@ Public Class COrderList
         Get
             ' The index is reused only while its entry count equals the list count. This
             ' catches items added through a List(Of COrder) reference, which skips the Add
-            ' overload below. If two orders share an OrderId, the counts never match, so the
+            ' overload above. If two orders share an OrderId, the counts never match, so the
             ' index is rebuilt on every lookup.
             If Not IsNothing(_index) AndAlso _index.Count = Me.Count Then Return _index
             ' Filled before it is stored, so a reader on another thread never sees a part-built index.

@@ -380,16 +380,16 @@ Partial Public Class CPaymentList
     Get
       ' Built on first use from the items present then, and again after Add or Remove.
       If IsNothing(_indexByOrderId) Then
-        Dim tmp As New Dictionary(Of Integer, CPaymentList)
+        Dim result As New Dictionary(Of Integer, CPaymentList)
         Dim list As CPaymentList = Nothing
         For Each obj As CPayment In Me
-          If Not tmp.TryGetValue(obj.PaymentOrderId, list) Then
+          If Not result.TryGetValue(obj.PaymentOrderId, list) Then
             list = New CPaymentList()
-            tmp(obj.PaymentOrderId) = list
+            result(obj.PaymentOrderId) = list
           End If
           list.Add(obj)
         Next
-        _indexByOrderId = tmp
+        _indexByOrderId = result
       End If
       Return _indexByOrderId
     End Get
@@ -417,16 +417,16 @@ Partial Public Class CPaymentList
     Get
       ' Built on first use, like IndexByOrderId, and holds at most two entries.
       If IsNothing(_indexByIsOk) Then
-        Dim tmp As New Dictionary(Of Boolean, CPaymentList)
+        Dim result As New Dictionary(Of Boolean, CPaymentList)
         Dim list As CPaymentList = Nothing
         For Each obj As CPayment In Me
-          If Not tmp.TryGetValue(obj.PaymentIsOk, list) Then
+          If Not result.TryGetValue(obj.PaymentIsOk, list) Then
             list = New CPaymentList()
-            tmp(obj.PaymentIsOk) = list
+            result(obj.PaymentIsOk) = list
           End If
           list.Add(obj)
         Next
-        _indexByIsOk = tmp
+        _indexByIsOk = result
       End If
       Return _indexByIsOk
     End Get

@@ -749,13 +749,13 @@ Partial Public Class CProduct
 			' The cached list is copied, edited and stored again instead of being changed in
 			' place, so a caller already iterating the old list is not disturbed.
 			Dim list As New CProductList(Cache)
-			Dim removed As Integer = list.Count
+			Dim beforeCount As Integer = list.Count
 			' Remove(Me) leaves the count unchanged when the cached entry is a different
 			' instance from this one, and the second removal then drops it by ProductId. With
 			' 10 cached items, a count still at 10 after the first call means the id lookup
 			' removes one, leaving 9.
 			list.Remove(Me)
-			If removed = list.Count Then list.Remove(CacheGetById(list))
+			If beforeCount = list.Count Then list.Remove(CacheGetById(list))
 			SetCache(list)
 		End SyncLock
 	End Sub

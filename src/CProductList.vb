@@ -34,29 +34,28 @@ Imports Framework
     End Property
     Public ReadOnly Property ConferenceSets() As CProductList
         Get
-            ' These numbers must match the ProductTypeId values stored on products; an id with no
-            ' products yields an empty list.
-            Return GetByTypeId(CType(1, Byte))
+            ' A type with no products yields an empty list.
+            Return GetByTypeId(EProductType.ConferenceSet)
         End Get
     End Property
     Public ReadOnly Property Manuals() As CProductList
         Get
-            Return GetByTypeId(CType(3, Byte))
+            Return GetByTypeId(EProductType.Manual)
         End Get
     End Property
     Public ReadOnly Property AudioTracks() As CProductList
         Get
-            Return GetByTypeId(CType(2, Byte))
+            Return GetByTypeId(EProductType.AudioTrack)
         End Get
     End Property
     Public ReadOnly Property Videos() As CProductList
         Get
-            Return GetByTypeId(CType(4, Byte))
+            Return GetByTypeId(EProductType.Video)
         End Get
     End Property
     Public ReadOnly Property Sermons() As CProductList
         Get
-            Return GetByTypeId(CType(5, Byte))
+            Return GetByTypeId(EProductType.Sermon)
         End Get
     End Property
 

@@ -121,8 +121,7 @@ Implements IComparable(Of CProductTopic)
 	Private Shared Function LoadCache() As CProductTopicList
 		' The parameterless constructor is used, and DefaultDataSrc here returns CDataSrc.Default,
 		' so the cache always holds that source's table.
-		Dim list As CProductTopicList = New  CProductTopic().SelectAll()
-		Return list
+		Return New CProductTopic().SelectAll()
 	End Function
 	''' <summary>
 	''' Sets the cache to the specified value
@@ -151,7 +150,7 @@ Implements IComparable(Of CProductTopic)
 		' The copy is saved into the target source using the given transaction, which may be
 		' Nothing.
 		Dim copy As CProductTopic = New  CProductTopic(Me, target)
-		copy.Save(DirectCast(txOrNull, IDbTransaction))
+		copy.Save(txOrNull)
 		Return copy
 	End Function
 #End Region
@@ -739,13 +738,13 @@ Implements IComparable(Of CProductTopic)
 	''' <remarks>Returns either 1 (true) or 0 (false)</remarks>
 	Public Shared Function InsertPair(ByVal pTProductId As Integer, ByVal pTTopicId As Integer, ByVal txOrNull As IDbTransaction, dataSrc As CDataSrc) As Integer
 		' The new row is bound to the data source passed in, not to the default one.
-		Dim x As CProductTopic = New  CProductTopic(dataSrc)
-		x.PTProductId = pTProductId
-		x.PTTopicId = pTTopicId
+		Dim pair As CProductTopic = New  CProductTopic(dataSrc)
+		pair.PTProductId = pTProductId
+		pair.PTTopicId = pTTopicId
 		' Any exception from Save is swallowed and reported as 0, whether the pair already exists
 		' or the database call failed. Callers only learn success or failure, never the cause.
 		Try
-			x.Save(CType(txOrNull, IDbTransaction))
+			pair.Save(txOrNull)
 			Return 1
 		Catch
 		End Try
@@ -756,13 +755,13 @@ Implements IComparable(Of CProductTopic)
 	''' </summary>
 	''' <returns>The number of deleted rows</returns>
     Public Shared Function DeletePair(ByVal pTProductId As Integer, ByVal pTTopicId As Integer, ByVal txOrNull As IDbTransaction, dataSrc As CDataSrc) As Integer
-		Dim c As CCriteriaList = New CCriteriaList()
-		c.Add("PTProductId" , pTProductId )
-		c.Add("PTTopicId" , pTTopicId )
+		Dim criteria As CCriteriaList = New CCriteriaList()
+		criteria.Add("PTProductId" , pTProductId )
+		criteria.Add("PTTopicId" , pTTopicId )
 		' Both key columns are in the criteria, so at most the one matching pair is expected here.
 		' The count returned is the number of rows selected, and it is returned only after
 		' DeleteAll finishes without throwing.
-		Dim list As CProductTopicList = New  CProductTopic(dataSrc).SelectWhere(c, txOrNull)
+		Dim list As CProductTopicList = New  CProductTopic(dataSrc).SelectWhere(criteria, txOrNull)
 		' The same transaction is used for the select and the delete, so both see the same
 		' uncommitted state.
 		list.DeleteAll(txOrNull)
@@ -772,10 +771,9 @@ Implements IComparable(Of CProductTopic)
 	''' Shows the existance of a pair
 	''' </summary>
 	Public Shared Function ExistsPair(ByVal pTProductId As Integer, ByVal pTTopicId As Integer, ByVal txOrNull As IDbTransaction, dataSrc As CDataSrc) As Boolean
-		Dim x As CProductTopic =  New CProductTopic(dataSrc)
         ' This is true when the key lookup returns at least one row. Passing the transaction lets
         ' a pair inserted earlier in that uncommitted transaction be seen.
-        Return x.SelectById(pTProductId ,pTTopicId ,txOrNull).Count > 0
+        Return New CProductTopic(dataSrc).SelectById(pTProductId ,pTTopicId ,txOrNull).Count > 0
 	End Function
 #End Region
 #Region "Cache"

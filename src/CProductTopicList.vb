@@ -6,7 +6,6 @@ Imports System.Data
 Imports System.Web
 
 Imports Framework
-Imports CRC = Framework.CReflection
 Imports CDAO = Framework.CDataAccessObjects
 
 <Global.System.CLSCompliant(True)> _
@@ -288,13 +287,13 @@ Public Class CProductTopicList
 
 #Region "HaveSameValue"
     Public Function HaveSameValue(ByVal propertyName As String) As Boolean
-        Return CRC.HaveSameValue(Me, propertyName)
+        Return CReflection.HaveSameValue(Me, propertyName)
     End Function
 #End Region
 
 #Region "SetSameValue"
     Public Sub SetSameValue(ByVal propertyName As String, ByVal value As Object)
-        CRC.SetSameValue(Me, propertyName, value)
+        CReflection.SetSameValue(Me, propertyName, value)
     End Sub
 #End Region
 

@@ -15,8 +15,7 @@ Partial Public Class CProductType
   End Property
 
   Protected Function Products_(ByVal tx As IDbTransaction) As CProductList
-    Dim p As New CProduct(Me.DataSrc())
-    Return p.SelectByTypeId(TypeId, tx)
+    Return New CProduct(Me.DataSrc()).SelectByTypeId(TypeId, tx)
   End Function
 #End Region
 
@@ -72,7 +71,7 @@ Partial Public Class CProductType
 
 #Region "Caching"
 
-  '''''' Cache implementation for SchemaTypes
+  '''''' Cache implementation for product types
   Private Shared Function LoadCache() As CProductTypeList
     Return New CProductType().SelectAll()
   End Function

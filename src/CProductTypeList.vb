@@ -27,8 +27,7 @@ Public Class CProductTypeList
   End Function
   Private m_names As List(Of String)
   ''' <summary>
-  ''' The value is cached on first read and not refreshed by Add or Remove. It holds Plural, not
-  ''' TypeName.
+  ''' Built on first read and dropped by Add or Remove. It holds Plural, not TypeName.
   ''' </summary>
   Public ReadOnly Property Names() As List(Of String)
     Get
@@ -120,8 +119,8 @@ Public Class CProductTypeList
   End Sub
   Public Sub ExportToCsv(ByVal filePath As String)
     ' An existing file at this path is overwritten.
-    Using sr As New StreamWriter((filePath))
-      ExportToCsv(sr)
+    Using sw As New StreamWriter(filePath)
+      ExportToCsv(sw)
     End Using
   End Sub
   Protected Sub ExportToCsv(ByVal sw As StreamWriter)
@@ -210,11 +209,11 @@ Public Class CProductTypeList
   Public Sub SaveAll()
     ' The data source is taken from the first item. An empty list does nothing.
     If Me.Count = 0 Then Return
-    SaveAll(CType(Me(0), CProductType).DataSrc)
+    SaveAll(Me(0).DataSrc)
   End Sub
   Public Sub DeleteAll()
     If Me.Count = 0 Then Return
-    DeleteAll(CType(Me(0), CProductType).DataSrc)
+    DeleteAll(Me(0).DataSrc)
   End Sub
   Public Sub SaveAll(ByVal dataSrc As CDataSrc)
     dataSrc.BulkSave(Me)
@@ -236,11 +235,11 @@ Public Class CProductTypeList
   End Sub
   Public Sub SaveAll(ByVal txIsolationLevel As IsolationLevel)
     If Me.Count = 0 Then Return
-    SaveAll(CType(Me(0), CProductType).DataSrc, txIsolationLevel)
+    SaveAll(Me(0).DataSrc, txIsolationLevel)
   End Sub
   Public Sub DeleteAll(ByVal txIsolationLevel As IsolationLevel)
     If Me.Count = 0 Then Return
-    DeleteAll(CType(Me(0), CProductType).DataSrc, txIsolationLevel)
+    DeleteAll(Me(0).DataSrc, txIsolationLevel)
   End Sub
   Public Sub SaveAll(ByVal dataSrc As CDataSrc, ByVal txIsolationLevel As IsolationLevel)
     dataSrc.BulkSave(Me, txIsolationLevel)
@@ -250,7 +249,7 @@ Public Class CProductTypeList
   End Sub
   Private m_ids As List(Of Byte)
   ''' <summary>
-  ''' The value is cached on first read and not refreshed by Add or Remove.
+  ''' Built on first read and returned as is until Add or Remove.
   ''' </summary>
   Public ReadOnly Property Ids() As List(Of Byte)
     Get

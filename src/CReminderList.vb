@@ -189,7 +189,7 @@ Public Class CReminderList
         ' Clamped so GetRange starts at index 0 or later. For example, with 10 records
         ' Bottom(3) takes indexes 7 to 9. A negative count still throws.
         If count > Me.Count Then count = Me.Count
-        Return New CReminderList(CType(Me.GetRange(Me.Count - count, count), System.Collections.IList))
+        Return New CReminderList(Me.GetRange(Me.Count - count, count))
     End Function
 
     Public Function Page(ByVal pageSize As Integer, ByVal pageIndex As Integer) As CReminderList
@@ -220,7 +220,7 @@ Public Class CReminderList
         End Sub
 
         Public Function Compare(x As CReminder, y As CReminder) As Integer Implements System.Collections.Generic.IComparer(Of CReminder).Compare
-            Return MyBase.Compare(CType(x, Object), CType(y, Object))
+            Return MyBase.Compare(x, y)
         End Function
     End Class
 

@@ -421,13 +421,13 @@ Public Class CSettingList
 			Dim list As CSettingList = Me
 			If IsNothing(_indexByTypeId) Then
 				Dim index As New System.Collections.Generic.Dictionary(Of Byte, CSettingList)
-				Dim list2 As CSettingList = Nothing
+				Dim listOrNull As CSettingList = Nothing
 				For Each obj As CSetting In list
-					If Not index.TryGetValue(obj.SettingTypeId, list2) Then
-						list2 = New CSettingList
-						index(obj.SettingTypeId) = list2
+					If Not index.TryGetValue(obj.SettingTypeId, listOrNull) Then
+						listOrNull = New CSettingList
+						index(obj.SettingTypeId) = listOrNull
 					End If
-					list2.Add(obj)
+					listOrNull.Add(obj)
 				Next
 				_indexByTypeId = index
 			End If

@@ -53,9 +53,9 @@ Public Class CSubmissionTypeList
         ' whether the clone succeeds or fails.
         Dim tx As IDbTransaction = con.BeginTransaction
         Try
-            Dim action As CSubmissionTypeList = Clone(target, tx)
+            Dim res As CSubmissionTypeList = Clone(target, tx)
             tx.Commit()
-            Return action
+            Return res
         Catch
             tx.Rollback()
             Throw
@@ -203,7 +203,7 @@ Public Class CSubmissionTypeList
 #Region " Compare "
 
         Public Overloads Function Compare(ByVal x As CSubmissionType, ByVal y As CSubmissionType) As Integer Implements System.Collections.Generic.IComparer(Of CSubmissionType).Compare
-            Return MyBase.Compare(CType(x, Object), CType(y, Object))
+            Return MyBase.Compare(x, y)
         End Function
 
 #End Region

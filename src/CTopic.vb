@@ -35,21 +35,21 @@ Imports System.Xml
   ''' Creates a new CTopic and loads the record identified by primary key from the database
   ''' </summary>
   Protected Friend Sub New(ByVal topicId As Int32)
-    MyBase.New(CType(topicId, Object))
+    MyBase.New(topicId)
   End Sub
 
   ''' <summary>
   ''' Creates a new CTopic (connected to the provided dataSrc) and loads the record identified by primary key from the database
   ''' </summary>
   Protected Friend Sub New(ByVal dataSrc As CDataSrc, ByVal topicId As Int32)
-    MyBase.New(dataSrc, CType(topicId, Object))
+    MyBase.New(dataSrc, topicId)
   End Sub
 
   ''' <summary>
   ''' Creates a new CTopic (connected to the provided dataSrc) and loads the record identified by primary key from the provided transaction
   ''' </summary>
   Protected Friend Sub New(ByVal dataSrc As CDataSrc, ByVal topicId As Int32, ByVal txOrNull As System.Data.IDbTransaction)
-    MyBase.New(dataSrc, CType(topicId, Object), txOrNull)
+    MyBase.New(dataSrc, topicId, txOrNull)
   End Sub
 
   Protected Overrides Sub InitValues_Custom()
@@ -349,7 +349,7 @@ Imports System.Xml
   End Function
 
   Protected Shadows Function SelectById(ByVal topicId As Int32) As CTopicList
-    Return CType(MyBase.SelectById(CType(topicId, Object)), CTopicList)
+    Return CType(MyBase.SelectById(topicId), CTopicList)
   End Function
 
   Protected Shadows Function SelectByIds(ByVal ids As System.Collections.Generic.List(Of Int32)) As CTopicList
@@ -409,7 +409,7 @@ Imports System.Xml
   End Function
 
   Friend Shadows Function SelectById(ByVal topicId As Int32, ByVal tx As IDbTransaction) As CTopicList
-    Return CType(MyBase.SelectById(CType(topicId, Object), tx), CTopicList)
+    Return CType(MyBase.SelectById(topicId, tx), CTopicList)
   End Function
 
   Friend Shadows Function SelectByIds(ByVal ids As System.Collections.Generic.List(Of Int32), ByVal tx As IDbTransaction) As CTopicList

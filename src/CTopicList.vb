@@ -372,8 +372,8 @@ Imports System.IO
   End Sub
 
   Public Function GetById(ByVal topicId As Int32) As CTopic
-    Dim key As CTopic = Nothing
-    If Index.TryGetValue(topicId, key) Then Return key
+    Dim item As CTopic = Nothing
+    If Index.TryGetValue(topicId, item) Then Return item
     Return Nothing
   End Function
 

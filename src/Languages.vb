@@ -61,15 +61,15 @@ Public Class CLanguage
 		#Region "Constructors >> All Other Constructors"
 
 	Protected Friend Sub New(ByVal languageId As Byte)
-		MyBase.New((languageId))
+		MyBase.New(languageId)
 	End Sub
 
 	Protected Friend Sub New(ByVal dataSrc As CDataSrc, ByVal languageId As Byte)
-		MyBase.New(dataSrc, (languageId))
+		MyBase.New(dataSrc, languageId)
 	End Sub
 
 	Protected Friend Sub New(ByVal dataSrc As CDataSrc, ByVal languageId As Byte, ByVal txOrNull As IDbTransaction)
-		MyBase.New(dataSrc, (languageId), (txOrNull))
+		MyBase.New(dataSrc, languageId, txOrNull)
 	End Sub
 
 		#End Region
@@ -140,10 +140,10 @@ Public Class CLanguage
 	'		delete it.
 	'		</summary>
 	Public Overrides Sub Delete(ByVal txOrNull As IDbTransaction)
-		' LanguageId 1 is the fallback language that other languages' products are moved to, so it
+		' English is the fallback language that other languages' products are moved to, so it
 		' can never be deleted. Every path through DeleteAll(txOrNull) reaches this check, because
 		' that overload calls Delete item by item.
-		If LanguageId = 1 Then
+		If LanguageId = ELanguage.English Then
 			Throw New Exception("Cannot delete this language")
 		Else
 			' The product reassignment below runs only when a transaction is supplied. With
@@ -155,10 +155,10 @@ Public Class CLanguage
 				' CProduct.Cache. The loop therefore sees the rows as this transaction sees them.
 				Dim languageProducts As CProductList = Products_(txOrNull)
 				For Each product As CProduct In languageProducts
-					' Products must be moved to language 1 and saved before the language row is
+					' Products must be moved to English and saved before the language row is
 					' deleted. In the other order they would still hold the LanguageId of a
 					' removed row.
-					product.ProductLanguageId = 1
+					product.ProductLanguageId = ELanguage.English
 					product.Save(txOrNull)
 				Next
 
@@ -197,7 +197,7 @@ Public Class CLanguage
 	''' Create a copy or clone of this object in the specified target CDataSrc.
 	''' </summary>
 	''' <param name="target">The target CDataSrc</param>
-	''' <returns>The clone instance with _isValid=True</returns>
+	''' <returns>The clone, saved in target</returns>
 	''' <remarks></remarks>
 	Public Function Clone(ByVal target As CDataSrc, ByVal txOrNull As IDbTransaction) As CLanguage
 		' The clone is saved immediately, inside txOrNull when one is given.
@@ -227,7 +227,7 @@ Public Class CLanguage
 	''' <param name="original">The original instance from which the new instance is created.</param>
 	''' <param name="target">The target  which will be assigned as _dataSrc
 	''' property of new instance.</param>
-	''' <remarks>The new instance is not copied to the database, but it is _isValid.</remarks>
+	''' <remarks>The new instance is not copied to the database.</remarks>
 	Public Sub New(ByVal original As CLanguage, ByVal target As CDataSrc)
 		' The id is not copied. With InsertPrimaryKey False, the key is left out of the insert
 		' when the clone is saved.
@@ -242,7 +242,7 @@ Public Class CLanguage
 		#Region "Constructors >> IDataReader Constructor"
 
 	''' <summary>
-	''' Returns a new  instance filled with the _isValid DataReader values
+	''' Returns a new  instance filled with the DataReader values
 	''' </summary>
 	Protected Sub New(ByVal dataSrc As CDataSrc, ByVal dr As IDataReader)
 		MyBase.New(dataSrc, dr)
@@ -253,7 +253,7 @@ Public Class CLanguage
 		#Region "Constructors >> DataRow Constructor"
 
 	''' <summary>
-	''' Returns a new  instance filled with the _isValid DataRow values
+	''' Returns a new  instance filled with the DataRow values
 	''' </summary>
 	Protected Sub New(ByVal dataSrc As CDataSrc, ByVal dr As DataRow)
 		MyBase.New(dataSrc, dr)
@@ -541,7 +541,7 @@ Public Class CLanguage
 		Return CType(MyBase.SelectWhere(criteria, tableOrJoin, orderBy, tx), CLanguageList)
 	End Function
 
-	'		Returns a new  instance filled with the DB _isValid.
+	'		Returns a new  instance filled with the DB values.
 	Friend Shadows Function SelectById(ByVal languageId As Byte, ByVal tx As IDbTransaction) As CLanguageList
 		Return CType(MyBase.SelectById(languageId, tx), CLanguageList)
 	End Function
@@ -656,19 +656,19 @@ Public Class CLanguage
 				Dim countBefore As Integer
 				' The cached list is never changed in place. A copy is edited and then stored, so
 				' a reader that already holds the old reference never sees it change during use.
-				Dim m_oList As New CLanguageList(Cache)
-				countBefore = m_oList.Count
+				Dim list As New CLanguageList(Cache)
+				countBefore = list.Count
 
 				' will call the CLanguage.Equals and remove if we are the same
-				m_oList.Remove(Me)
+				list.Remove(Me)
 
 				' If the count did not change, Remove(Me) found no equal item, meaning the cached
 				' entry is a different instance. In that case it is removed by LanguageId instead.
-				If countBefore = m_oList.Count Then
-					m_oList.Remove(CType(Me.CacheGetById(m_oList), CLanguage))
+				If countBefore = list.Count Then
+					list.Remove(Me.CacheGetById(list))
 				End If
 
-				SetCache(m_oList) 'put updated value in the cache
+				SetCache(list) 'put updated value in the cache
 			End SyncLock
 		End If
 	End Sub
@@ -676,9 +676,9 @@ Public Class CLanguage
 	Protected Overrides Sub CacheInsert()
 		If Not CacheIsNull() Then
 			SyncLock CACHE_KEY
-				Dim m_oList As New CLanguageList(Cache)
-				m_oList.Add(Me)
-				SetCache(m_oList) 'put updated value in the cache
+				Dim list As New CLanguageList(Cache)
+				list.Add(Me)
+				SetCache(list) 'put updated value in the cache
 			End SyncLock
 		End If
 	End Sub
@@ -686,14 +686,14 @@ Public Class CLanguage
 	Protected Overrides Sub CacheUpdate()
 		If Not CacheIsNull() Then
 			SyncLock CACHE_KEY
-				Dim m_oList As New CLanguageList(Cache)
+				Dim list As New CLanguageList(Cache)
 				' If this exact instance is not cached, the cached object with the same LanguageId
 				' is replaced by this one. If it is cached, only the re-sort in SetCache happens.
-				If Not m_oList.Contains(Me) Then
-					m_oList.Remove(CType(Me.CacheGetById(m_oList), CLanguage))
-					m_oList.Add(Me)
+				If Not list.Contains(Me) Then
+					list.Remove(Me.CacheGetById(list))
+					list.Add(Me)
 				End If
-				SetCache(m_oList) 'put updated value in the cache            
+				SetCache(list) 'put updated value in the cache            
 			End SyncLock
 		End If
 	End Sub
@@ -827,8 +827,7 @@ Public Class CLanguageList
 			Return Clone(target, Nothing)
 		End If
 
-		Dim l_dataSrc As CDataSrc = target 
-		Dim l_connection As IDbConnection = l_dataSrc.Local.Connection()
+		Dim l_connection As IDbConnection = target.Local.Connection()
 		' One transaction covers the whole list. If any single clone fails, everything is rolled
 		' back, the exception is rethrown, and the connection is closed either way.
 		Dim l_transaction As IDbTransaction = l_connection.BeginTransaction()
@@ -977,7 +976,7 @@ Public Class CLanguageList
 		If count >= Me.Count Then
 			Return Me
 		Else
-			Return New CLanguageList(CUtilities.Page(CType(Me, IList), count, 0))
+			Return New CLanguageList(CUtilities.Page(Me, count, 0))
 		End If
 	End Function
 
@@ -995,7 +994,7 @@ Public Class CLanguageList
 		' The count is clamped to the list size. For example, with 5 items, Bottom(2) is
 		' GetRange(3, 2), the last two. A negative count is not clamped, and GetRange throws.
 		If count > Me.Count Then count = Me.Count
-		Return New CLanguageList(CType(Me.GetRange(Me.Count - count, count), IList))
+		Return New CLanguageList(Me.GetRange(Me.Count - count, count))
 	End Function
 
 		#End Region
@@ -1012,7 +1011,7 @@ Public Class CLanguageList
 	''' <remarks></remarks>
 	Public Function Page(ByVal pageSize As Integer, ByVal pageIndex As Integer) As CLanguageList
 		' pageIndex starts at 0. The last page may be shorter than pageSize.
-		Return New CLanguageList(CUtilities.Page(CType(Me, IList), pageSize, pageIndex))
+		Return New CLanguageList(CUtilities.Page(Me, pageSize, pageIndex))
 	End Function
 
 		#End Region
@@ -1024,7 +1023,7 @@ Public Class CLanguageList
 		#Region "Commonality >> HasSameValue"
 
 	''' <summary>
-	''' Returns True if all of the _isValid in the list have the same _isValid for the named property
+	''' Returns True if all of the objects in the list have the same value for the named property
 	''' </summary>
 	''' <param name="propertyName">The namespace qualified property name to check</param>
 	''' <returns>True if all are common</returns>
@@ -1034,7 +1033,7 @@ Public Class CLanguageList
 	''' change support.
 	''' </remarks>
 	Public Function HaveSameValue(ByVal propertyName As String) As Boolean
-		Return CReflection.HaveSameValue(CType(Me, IList), propertyName)
+		Return CReflection.HaveSameValue(Me, propertyName)
 	End Function
 
 		#End Region
@@ -1042,7 +1041,7 @@ Public Class CLanguageList
 		#Region "Commonality >> SetSameValue"
 
 	''' <summary>
-	''' Called to set the _isValid for all the _isValid in the named property to the specified value.
+	''' Called to set the named property of all the objects in the list to the specified value.
 	''' </summary>
 	''' <param name="propertyName">The namespace qualified property name to set.</param>
 	''' <param name="value">The value to set for all objects named property.</param>
@@ -1052,7 +1051,7 @@ Public Class CLanguageList
 	''' It is supported by CReflection.SetSameValue
 	''' </remarks>
 	Public Sub SetSameValue(ByVal propertyName As String,  ByVal value As Object)
-		 CReflection.SetSameValue(CType(Me, IList), propertyName,  value)
+		 CReflection.SetSameValue(Me, propertyName,  value)
 	End Sub
 
 		#End Region
@@ -1098,7 +1097,7 @@ Public Class CLanguageList
 	#Region "Save and delete methods"
 
 	''' <summary>
-	''' Saves all the _isValid in the list.
+	''' Saves all the objects in the list.
 	''' </summary>        
 	Public Sub SaveAll()
 		If Me.Count = 0 Then Return
@@ -1108,7 +1107,7 @@ Public Class CLanguageList
 	End Sub
 
 	''' <summary>
-	''' Deletes all the _isValid in the list.
+	''' Deletes all the objects in the list.
 	''' </summary>
 	Public Sub DeleteAll()
 		If Me.Count = 0 Then Return
@@ -1116,7 +1115,7 @@ Public Class CLanguageList
 	End Sub
 
 	''' <summary>
-	''' Saves all the _isValid into the objects DataSrc and without a transaction.
+	''' Saves all the objects into the objects DataSrc and without a transaction.
 	''' </summary>
 	Public Sub SaveAll(ByVal dataSrc As CDataSrc)
 		dataSrc.BulkSave(Me)
@@ -1128,7 +1127,7 @@ Public Class CLanguageList
 	End Sub
 
 	''' <summary>
-	''' Saves all the _isValid in the list.
+	''' Saves all the objects in the list.
 	''' </summary>
 	''' <param name="txOrNull">A IDbTransaction to use for the operation, or Nothing if no 
 	'''   transaction is to be used.</param>
@@ -1141,7 +1140,7 @@ Public Class CLanguageList
 	End Sub
 
 	''' <summary>
-	''' Permanently removes all the _isValid in the list from the database
+	''' Permanently removes all the objects in the list from the database
 	''' </summary>
 	''' <param name="txOrNull">A connection to use for the operation, or Nothing if no 
 	'''   transaction is to be used.</param>
@@ -1198,8 +1197,7 @@ Public Class CLanguageList
 	''' </summary>
 	Public ReadOnly Property Ids() As List(Of Byte)
 		Get
-			' The ids are built on first read and then kept. Later Add or Remove calls on this
-			' list are not reflected in them.
+			' The ids are built on first read, and again after Add or Remove.
 			If m_ids Is Nothing Then
 				Dim l_ids As New List(Of Byte)(Me.Count)
 				For Each obj As CLanguage In Me
@@ -1316,8 +1314,7 @@ Public Class CLanguageList
 		#Region "Indexing methods"
 
 	''' <summary>
-	''' The index is either created if it doesn't exist, or updated from the most recently
-	''' added objects.
+	''' Reused while its count equals the list count, otherwise rebuilt from every item.
 	''' </summary>
 	Private ReadOnly Property Index() As Dictionary(Of Byte, CLanguage)
 		Get
@@ -1347,8 +1344,7 @@ Public Class CLanguageList
 		End Get
 	End Property
 	''' <summary>
-	''' This index is copied by reference in New(CLanguageList), so a copied list and its source
-	''' share one dictionary until either one rebuilds it.
+	''' Not serialized; rebuilt on first lookup after deserialization.
 	''' </summary>
 	<NonSerialized()> Private m_index As Dictionary(Of Byte, CLanguage)
 
