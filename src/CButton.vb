@@ -69,8 +69,7 @@ Partial Public Class CButton
     End Property
 
     Protected Function Products_(ByVal tx As IDbTransaction) As CProductList
-        Dim relatedObj As CProduct = New CProduct(DataSrc)
-        Return relatedObj.SelectByPaypalButtonId(Me.ButtonId, tx)
+        Return New CProduct(DataSrc).SelectByPaypalButtonId(Me.ButtonId, tx)
     End Function
 
 #End Region
@@ -98,8 +97,7 @@ Partial Public Class CButton
 #Region "Public Interface"
 
     Private Shared Function LoadCache() As CButtonList
-        Dim newList As CButtonList = New CButton().SelectAll()
-        Return newList
+        Return New CButton().SelectAll()
     End Function
 
     ''' <summary>

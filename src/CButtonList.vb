@@ -61,10 +61,10 @@ Public Class CButtonList
         ' is closed whether it commits or not.
         Dim tx As IDbTransaction = conn.BeginTransaction()
         Try
-            Dim relatedObjs As CButtonList = Clone(target, tx)
+            Dim clones As CButtonList = Clone(target, tx)
             tx.Commit()
 
-            Return relatedObjs
+            Return clones
         Catch
             tx.Rollback()
             Throw
@@ -137,7 +137,7 @@ Public Class CButtonList
     End Sub
 
     Public Sub New(ByVal list As CButtonList)
-        MyBase.New(CType(list, System.Collections.Generic.IEnumerable(Of CButton)))
+        MyBase.New(list)
         ' The copy gets its own copy of the source list's index dictionary, so Add and Remove on
         ' either list leave the other's index alone.
         If Not IsNothing(list._index) Then Me._index = New Dictionary(Of Int32, CButton)(list._index)

@@ -122,8 +122,7 @@ Partial Public Class CButton
     ''' </summary>
     Public Function CompareTo(ByVal other As CButton) As Integer _
         Implements IComparable(Of CButton).CompareTo
-        Dim thisObj As CButton = Me
-        Return thisObj.ButtonPrice.CompareTo(other.ButtonPrice)
+        Return Me.ButtonPrice.CompareTo(other.ButtonPrice)
     End Function
 
     Protected Overrides ReadOnly Property InsertPrimaryKey() As Boolean

@@ -404,9 +404,7 @@ Public Class CCrowdSourcingList
 
   Public ReadOnly Property Transcripts() As CCrowdSourcingList
     Get
-      Dim items As CCrowdSourcingList
-      items = GetBySubmissionTypeId(1)
-      Return items
+      Return GetBySubmissionTypeId(ESubmissionType.Transcription)
     End Get
   End Property
 
