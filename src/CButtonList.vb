@@ -30,12 +30,11 @@ Public Class CButtonList
         If IsNothing(nameOrId) Then nameOrId = String.Empty
         nameOrId = nameOrId.Trim().ToLower()
 
-        Dim thisList As CButtonList = Me
 
-        If String.IsNullOrEmpty(nameOrId) Then Return thisList
+        If String.IsNullOrEmpty(nameOrId) Then Return Me
         Dim matches As New CButtonList()
 
-        For Each obj As CButton In thisList
+        For Each obj As CButton In Me
             If Match(nameOrId, obj) Then matches.Add(obj)
         Next
 
@@ -74,10 +73,9 @@ Public Class CButtonList
     End Function
 
     Public Function Clone(ByVal target As CDataSrc, ByVal txOrNull As IDbTransaction) As CButtonList
-        Dim thisList As CButtonList = Me
         Dim clones As CButtonList = New CButtonList(Me.Count)
 
-        For Each obj As CButton In thisList
+        For Each obj As CButton In Me
             clones.Add(obj.Clone(target, txOrNull))
         Next
 
@@ -112,12 +110,11 @@ Public Class CButtonList
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As StreamWriter)
-        Dim list As CButtonList = Me
         ' ButtonName is left out of the export; the header and value arrays must keep the same
         ' order.
         Dim columnNames As String() = New String() {"ButtonId", "ButtonPaypalCode", "ButtonPrice", "ButtonCreated"}
         CDataSrc.ExportToCsv(columnNames, sw)
-        For Each obj As CButton In list
+        For Each obj As CButton In Me
             Dim values As Object() = New Object() {obj.ButtonId, obj.ButtonPaypalCode, obj.ButtonPrice, obj.ButtonCreated}
             CDataSrc.ExportToCsv(values, sw)
         Next
@@ -229,15 +226,13 @@ Public Class CButtonList
     End Sub
 
     Public Sub SaveAll(ByVal txOrNull As IDbTransaction)
-        Dim thisList As CButtonList = Me
-        For Each obj As CButton In thisList
+        For Each obj As CButton In Me
             obj.Save(txOrNull)
         Next
     End Sub
 
     Public Sub DeleteAll(ByVal txOrNull As IDbTransaction)
-        Dim thisList As CButtonList = Me
-        For Each obj As CButton In thisList
+        For Each obj As CButton In Me
             obj.Delete(txOrNull)
         Next
     End Sub
@@ -268,11 +263,10 @@ Public Class CButtonList
 
     Public ReadOnly Property Ids() As List(Of Int32)
         Get
-            Dim thisList As CButtonList = Me
             ' Built on the first read and then returned as is until Add or Remove drops it.
             If m_ids Is Nothing Then
-                Dim list As List(Of Int32) = New List(Of Int32)(thisList.Count)
-                For Each obj As CButton In thisList
+                Dim list As List(Of Int32) = New List(Of Int32)(Me.Count)
+                For Each obj As CButton In Me
                     list.Add(obj.ButtonId)
                 Next
 
@@ -351,7 +345,6 @@ Public Class CButtonList
 
     Private ReadOnly Property Index() As Dictionary(Of Int32, CButton)
         Get
-            Dim thisList As CButtonList = Me
             If Not IsNothing(_index) Then
                 ' The index is reused only while its size equals the list's. With two buttons
                 ' sharing an id the sizes never match, so every call rebuilds it and the last of
@@ -361,7 +354,7 @@ Public Class CButtonList
 
             ' Filled before it is stored, so a reader on another thread never sees a part-built index.
             Dim result As New Dictionary(Of Int32, CButton)(Count)
-            For Each obj As CButton In thisList
+            For Each obj As CButton In Me
                 result(obj.ButtonId) = obj
             Next
 

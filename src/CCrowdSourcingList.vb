@@ -104,13 +104,12 @@ Public Class CCrowdSourcingList
       If IsNothing(nameOrId) Then nameOrId = String.Empty
       nameOrId = nameOrId.Trim.ToLower
 
-      Dim list As CCrowdSourcingList = Me
 
       If String.IsNullOrEmpty(nameOrId) Then
-        Return list
+        Return Me
       Else
         Dim l As New CCrowdSourcingList
-        For Each o As CCrowdSourcing In list
+        For Each o As CCrowdSourcing In Me
           If Match(nameOrId, o) Then l.Add(o)
         Next
         Return l
@@ -161,9 +160,8 @@ Public Class CCrowdSourcingList
     End Function
 
     Public Function Clone(ByVal target As Framework.CDataSrc, ByVal txOrNull As IDbTransaction) As CCrowdSourcingList
-      Dim thus As CCrowdSourcingList = Me
       Dim l As New CCrowdSourcingList(Me.Count)
-      For Each o As CCrowdSourcing In thus
+      For Each o As CCrowdSourcing In Me
         ' Clones keep the order of this list.
         l.Add(o.Clone(target, txOrNull))
       Next
@@ -196,7 +194,6 @@ Public Class CCrowdSourcingList
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As IO.StreamWriter)
-      Dim thus As CCrowdSourcingList = Me
       Dim sa() As String
       Dim oa() As Object
 
@@ -205,7 +202,7 @@ Public Class CCrowdSourcingList
       sa = New String() {"CrowdId", "CrowdSubmissionTypeId", "CrowdProductId", "CrowdName", "CrowdEmail", "CrowdFileName", "CrowdIsAccepted", "CrowdCreated"}
       Framework.CDataSrc.ExportToCsv(sa, sw)
 
-      For Each obj As CCrowdSourcing In thus
+      For Each obj As CCrowdSourcing In Me
           oa = New Object() {obj.CrowdId, obj.CrowdSubmissionTypeId, obj.CrowdProductId, obj.CrowdName, obj.CrowdEmail, obj.CrowdFileName, obj.CrowdIsAccepted, obj.CrowdCreated}
           Framework.CDataSrc.ExportToCsv(oa, sw)
       Next
@@ -241,17 +238,15 @@ Public Class CCrowdSourcingList
   End Sub
 
   Public Sub SaveAll(ByVal txOrNull As IDbTransaction)
-    Dim thus As CCrowdSourcingList = Me
     ' Items are saved one by one in list order. If one fails, the earlier saves stay unless the
     ' caller rolls back the transaction. With Nothing, each save stands alone.
-    For Each obj As CCrowdSourcing In thus
+    For Each obj As CCrowdSourcing In Me
       obj.Save(txOrNull)
     Next
   End Sub
 
   Public Sub DeleteAll(ByVal txOrNull As IDbTransaction)
-    Dim thus As CCrowdSourcingList = Me
-    For Each obj As CCrowdSourcing In thus
+    For Each obj As CCrowdSourcing In Me
       obj.Delete(txOrNull)
     Next
   End Sub
@@ -283,12 +278,11 @@ Public Class CCrowdSourcingList
 
   Public ReadOnly Property Ids As List(Of Integer)
     Get
-      Dim thus As CCrowdSourcingList = Me
       ' Built from the items present at first read, and again after Add or Remove.
       If (m_ids Is Nothing) Then
         Dim l As New List(Of Integer)(Me.Count)
         Dim item As CCrowdSourcing
-        For Each item In thus
+        For Each item In Me
           l.Add(item.CrowdId)
         Next
         m_ids = l
@@ -350,10 +344,9 @@ Public Class CCrowdSourcingList
   End Sub
 
   Public Function GetById(ByVal crowdId As Int32) As CCrowdSourcing
-    Dim thus As CCrowdSourcingList = Me
     Dim result As CCrowdSourcing = Nothing
     ' Returns Nothing when no item has this id.
-    thus.Index.TryGetValue(crowdId, result)
+    Me.Index.TryGetValue(crowdId, result)
     Return result
   End Function
 
@@ -365,7 +358,6 @@ Public Class CCrowdSourcingList
 
   Private ReadOnly Property Index As Dictionary(Of Integer, CCrowdSourcing)
     Get
-      Dim thus As CCrowdSourcingList = Me
       ' The cache is reused only while it holds as many entries as the list has items. This
       ' catches items added through base List methods. With duplicate CrowdIds it always holds
       ' fewer, so it is rebuilt on every lookup, and the last duplicate wins.
@@ -377,7 +369,7 @@ Public Class CCrowdSourcingList
       Dim result As New Dictionary(Of Integer, CCrowdSourcing)(Me.Count)
 
       'build the index
-      For Each obj As CCrowdSourcing In thus
+      For Each obj As CCrowdSourcing In Me
         result(obj.CrowdId) = obj
       Next
 
@@ -391,13 +383,12 @@ Public Class CCrowdSourcingList
 #Region "CrowdSubmissionTypeId"
 
   Public Function GetBySubmissionTypeId(ByVal submissionTypeId As Byte) As CCrowdSourcingList
-    Dim thus As CCrowdSourcingList = Me
     Dim result As CCrowdSourcingList = Nothing
     ' On a miss, an empty list is stored under the key, so later calls return that same
     ' instance.
-    If (Not thus.IndexBySubmissionTypeId.TryGetValue(submissionTypeId, result)) Then
+    If (Not Me.IndexBySubmissionTypeId.TryGetValue(submissionTypeId, result)) Then
       result = New CCrowdSourcingList
-      thus.IndexBySubmissionTypeId(submissionTypeId) = result
+      Me.IndexBySubmissionTypeId(submissionTypeId) = result
     End If
     Return result
   End Function
@@ -413,13 +404,12 @@ Public Class CCrowdSourcingList
 
   Private ReadOnly Property IndexBySubmissionTypeId As Dictionary(Of Byte, CCrowdSourcingList)
     Get
-      Dim thus As CCrowdSourcingList = Me
       ' Grouped on first use and reused until Add or Remove drops the groups.
       If (_indexBySubmissionTypeId Is Nothing) Then
         Dim index As New Dictionary(Of Byte, CCrowdSourcingList)
         Dim list As CCrowdSourcingList = Nothing
         Dim obj As CCrowdSourcing
-        For Each obj In thus
+        For Each obj In Me
           If Not index.TryGetValue(obj.CrowdSubmissionTypeId, list) Then
             list = New CCrowdSourcingList
             index(obj.CrowdSubmissionTypeId) = list
@@ -437,13 +427,12 @@ Public Class CCrowdSourcingList
 #Region "CrowdProductId"
 
   Public Function GetByProductId(ByVal productId As Int32) As CCrowdSourcingList
-    Dim thus As CCrowdSourcingList = Me
     Dim result As CCrowdSourcingList = Nothing
     ' On a miss, an empty list is stored under the key, so later calls return that same
     ' instance.
-    If (Not thus.IndexByProductId.TryGetValue(productId, result)) Then
+    If (Not Me.IndexByProductId.TryGetValue(productId, result)) Then
       result = New CCrowdSourcingList
-      thus.IndexByProductId(productId) = result
+      Me.IndexByProductId(productId) = result
     End If
     Return result
   End Function
@@ -453,13 +442,12 @@ Public Class CCrowdSourcingList
 
   Private ReadOnly Property IndexByProductId As Dictionary(Of Int32, CCrowdSourcingList)
     Get
-      Dim thus As CCrowdSourcingList = Me
       ' Grouped on first use, and again after Add or Remove.
       If (_indexByProductId Is Nothing) Then
         Dim index As New Dictionary(Of Int32, CCrowdSourcingList)
         Dim list As CCrowdSourcingList = Nothing
         Dim obj As CCrowdSourcing
-        For Each obj In thus
+        For Each obj In Me
           If Not index.TryGetValue(obj.CrowdProductId, list) Then
             list = New CCrowdSourcingList
             index(obj.CrowdProductId) = list
@@ -477,13 +465,12 @@ Public Class CCrowdSourcingList
 #Region "CrowdLanguageId"
 
   Public Function GetByLanguageId(ByVal languageId As Byte) As CCrowdSourcingList
-    Dim thus As CCrowdSourcingList = Me
     Dim result As CCrowdSourcingList = Nothing
     ' On a miss, an empty list is stored under the key, so later calls return that same
     ' instance.
-    If (Not thus.IndexByLanguageId.TryGetValue(languageId, result)) Then
+    If (Not Me.IndexByLanguageId.TryGetValue(languageId, result)) Then
       result = New CCrowdSourcingList
-      thus.IndexByLanguageId(languageId) = result
+      Me.IndexByLanguageId(languageId) = result
     End If
     Return result
   End Function
@@ -493,13 +480,12 @@ Public Class CCrowdSourcingList
 
   Private ReadOnly Property IndexByLanguageId As Dictionary(Of Byte, CCrowdSourcingList)
     Get
-      Dim thus As CCrowdSourcingList = Me
       ' Grouped on first use, and again after Add or Remove.
       If (_indexByLanguageId Is Nothing) Then
         Dim index As New Dictionary(Of Byte, CCrowdSourcingList)
         Dim list As CCrowdSourcingList = Nothing
         Dim obj As CCrowdSourcing
-        For Each obj In thus
+        For Each obj In Me
           If Not index.TryGetValue(obj.CrowdLanguageId, list) Then
             list = New CCrowdSourcingList
             index(obj.CrowdLanguageId) = list
@@ -517,12 +503,11 @@ Public Class CCrowdSourcingList
 #Region "CrowdIsAccepted"
 
   Public Function GetByIsAccepted(ByVal isAccepted As Boolean) As CCrowdSourcingList
-    Dim thus As CCrowdSourcingList = Me
     Dim result As CCrowdSourcingList = Nothing
     ' At most two groups exist. A missing one is stored as an empty list.
-    If (Not thus.IndexByIsAccepted.TryGetValue(isAccepted, result)) Then
+    If (Not Me.IndexByIsAccepted.TryGetValue(isAccepted, result)) Then
       result = New CCrowdSourcingList
-      thus.IndexByIsAccepted(isAccepted) = result
+      Me.IndexByIsAccepted(isAccepted) = result
     End If
     Return result
   End Function
@@ -532,13 +517,12 @@ Public Class CCrowdSourcingList
 
   Private ReadOnly Property IndexByIsAccepted As Dictionary(Of Boolean, CCrowdSourcingList)
     Get
-      Dim thus As CCrowdSourcingList = Me
       ' Grouped on first use, and again after Add or Remove.
       If (_indexByIsAccepted Is Nothing) Then
         Dim index As New Dictionary(Of Boolean, CCrowdSourcingList)
         Dim list As CCrowdSourcingList = Nothing
         Dim obj As CCrowdSourcing
-        For Each obj In thus
+        For Each obj In Me
           If Not index.TryGetValue(obj.CrowdIsAccepted, list) Then
             list = New CCrowdSourcingList
             index(obj.CrowdIsAccepted) = list

@@ -15,12 +15,11 @@ Public Class CCustomerList
 		If IsNothing(nameOrId) Then nameOrId = String.Empty
 		nameOrId = nameOrId.Trim.ToLower
 
-		Dim list As CCustomerList = Me
 
 		' An empty search returns this list itself, not a copy.
-		If String.IsNullOrEmpty(nameOrId) Then Return list
+		If String.IsNullOrEmpty(nameOrId) Then Return Me
 		Dim newList As New CCustomerList
-		For Each Item As CCustomer In list
+		For Each Item As CCustomer In Me
 			If Match(nameOrId, Item) Then newList.Add(Item)
 		Next
 		Return newList
@@ -59,9 +58,8 @@ Public Class CCustomerList
 		End If
 	End Function
 	Public Function Clone(ByVal target As CDataSrc, ByVal txOrNull As IDbTransaction) As CCustomerList
-		Dim source As CCustomerList = Me
 		Dim retval As New CCustomerList(Me.Count)
-		For Each obj In source
+		For Each obj In Me
 			retval.Add(obj.Clone(target, txOrNull))
 		Next
 		Return retval
@@ -86,7 +84,6 @@ Public Class CCustomerList
 		End Using
 	End Sub
 	Protected Sub ExportToCsv(ByVal sw As StreamWriter)
-		Dim source As CCustomerList = Me
 		Dim header As String() = {
 																"CustomerId",
 																"CustomerEmail",
@@ -94,7 +91,7 @@ Public Class CCustomerList
 																"CustomerSendMeNewsletter"
 															}
 		CDataSrc.ExportToCsv(header, sw)
-		For Each obj In source
+		For Each obj In Me
 			Dim row As Object() = {
 																obj.CustomerId,
 																obj.CustomerEmail,
@@ -112,8 +109,7 @@ Public Class CCustomerList
 		Me.PreloadOrders(New COrder().SelectByCustomerIds(Ids))
 	End Sub
 	Public Sub PreloadOrders(ByVal allOrders As COrderList)
-		Dim source As CCustomerList = Me
-		For Each obj In source
+		For Each obj In Me
 			obj.Orders = allOrders.GetByCustomerId(obj.CustomerId)
 			' Sets the back-reference so each order list knows its customer.
 			obj.Orders.Customer = obj

@@ -30,12 +30,11 @@ Public Class CEmailTemplateList
 			' Lower-cased once here, so Match can compare it against lower-cased fields.
 			nameOrId = nameOrId.Trim.ToLower
 
-			Dim source As CEmailTemplateList = Me
 			' An empty search returns this same list, not a copy.
-			If String.IsNullOrEmpty(nameOrId) Then Return source
+			If String.IsNullOrEmpty(nameOrId) Then Return Me
 
 			Dim destination As New CEmailTemplateList
-			For Each obj As CEmailTemplate In source
+			For Each obj As CEmailTemplate In Me
 				If Match(nameOrId, obj) Then
 					destination.Add(obj)
 				End If
@@ -83,10 +82,9 @@ Public Class CEmailTemplateList
 		End Function
 
 		Public Function Clone(ByVal target As CDataSrc, ByVal txOrNull As IDbTransaction) As CEmailTemplateList
-     Dim source As CEmailTemplateList = Me
 			Dim dest As New CEmailTemplateList(Me.Count)
 
-			For Each item As CEmailTemplate In source
+			For Each item As CEmailTemplate In Me
 				dest.Add(item.Clone(target, txOrNull))
 			Next
 
@@ -115,7 +113,6 @@ Public Class CEmailTemplateList
 		End Sub
 
 		Protected Shadows Sub ExportToCsv(ByVal sw As System.IO.StreamWriter)
-			Dim source As CEmailTemplateList = Me
 
 			' Seven columns, indexes 0 to 6. The headings must stay in the same order as the
 			' values written for each row.
@@ -134,7 +131,7 @@ Public Class CEmailTemplateList
 
 			CDataSrc.ExportToCsv(heading, sw)
 
-			For Each obj In source
+			For Each obj In Me
 				values = New Object(6) {}
 				values(0) = obj.TemplateId
 				values(1) = obj.TemplateName
@@ -224,15 +221,14 @@ Public Class CEmailTemplateList
   End Class
 
   Public Function SortBy(ByVal propertyName As String, Optional ByVal descending As Boolean = False) As CEmailTemplateList
-    Dim source As CEmailTemplateList = Me
     ' The sort is done on a copy, so this list keeps its order.
-    Dim dest As New CEmailTemplateList(source)
+    Dim dest As New CEmailTemplateList(Me)
 
-    If source.Count = 0 Then
+    If Me.Count = 0 Then
       Return dest
     End If
 
-    dest.Sort(New CEmailTemplateList_SortBy(propertyName, descending, source))
+    dest.Sort(New CEmailTemplateList_SortBy(propertyName, descending, Me))
 
     Return dest
   End Function
@@ -261,16 +257,14 @@ Public Class CEmailTemplateList
   End Sub
 
   Public Sub SaveAll(ByVal txOrNull As IDbTransaction)
-    Dim source As CEmailTemplateList = Me
     ' Items are saved one by one in list order, all under the given transaction or none.
-    For Each obj As CEmailTemplate In source
+    For Each obj As CEmailTemplate In Me
       obj.Save(txOrNull)
     Next
   End Sub
 
   Public Sub DeleteAll(ByVal txOrNull As IDbTransaction)
-    Dim source As CEmailTemplateList = Me
-    For Each obj As CEmailTemplate In source
+    For Each obj As CEmailTemplate In Me
       obj.Delete(txOrNull)
     Next
   End Sub
@@ -296,10 +290,9 @@ Public Class CEmailTemplateList
 
   Public ReadOnly Property Ids() As List(Of Integer)
     Get
-      Dim source As CEmailTemplateList = Me
       If m_ids Is Nothing Then
         Dim list As New List(Of Integer)(Count)
-        For Each obj As CEmailTemplate In source
+        For Each obj As CEmailTemplate In Me
           list.Add(obj.TemplateId)
         Next
         m_ids = list
@@ -391,21 +384,20 @@ Public Class CEmailTemplateList
 
   Private ReadOnly Property Index() As Dictionary(Of Integer, CEmailTemplate)
     Get
-      Dim source As CEmailTemplateList = Me
 
       ' The cached index is reused only while its size equals the list's size. With duplicate
       ' TemplateIds it is smaller, so it is rebuilt on every lookup and the last item with each id
       ' wins.
       If Not IsNothing(_index) Then
-        If _index.Count = source.Count Then
+        If _index.Count = Me.Count Then
           Return _index
         End If
       End If
 
       ' Filled before it is stored, so a reader on another thread never sees a part-built index.
-      Dim result As New Dictionary(Of Integer, CEmailTemplate)(source.Count)
+      Dim result As New Dictionary(Of Integer, CEmailTemplate)(Me.Count)
 
-      For Each item As CEmailTemplate In source
+      For Each item As CEmailTemplate In Me
         ' Indexer assignment, not Dictionary.Add, so a duplicate id overwrites instead of
         ' throwing.
         result(item.TemplateId) = item
@@ -433,7 +425,6 @@ Public Class CEmailTemplateList
 
   Private ReadOnly Property IndexByProductTypeId() As Dictionary(Of Integer, CEmailTemplateList)
     Get
-      Dim source As CEmailTemplateList = Me
 
       ' Built from the current contents and then kept for later calls until Add or Remove.
       If IsNothing(_indexByProductTypeId) Then
@@ -441,7 +432,7 @@ Public Class CEmailTemplateList
 
         Dim result As CEmailTemplateList = Nothing
 
-        For Each item As CEmailTemplate In source
+        For Each item As CEmailTemplate In Me
           If Not relationship.TryGetValue(item.TemplateProductTypeId, result) Then
             result = New CEmailTemplateList
             relationship.Item(item.TemplateProductTypeId) = result
@@ -476,14 +467,13 @@ Public Class CEmailTemplateList
 
   Private ReadOnly Property IndexByHasSubject() As Dictionary(Of Boolean, CEmailTemplateList)
     Get
-      Dim source As CEmailTemplateList = Me
 
       If IsNothing(_indexByHasSubject) Then
         Dim relationship As New Dictionary(Of Boolean, CEmailTemplateList)
 
         Dim result As CEmailTemplateList = Nothing
 
-        For Each item As CEmailTemplate In source
+        For Each item As CEmailTemplate In Me
           If Not relationship.TryGetValue(item.TemplateHasSubject, result) Then
             result = New CEmailTemplateList
             relationship.Item(item.TemplateHasSubject) = result
@@ -516,14 +506,13 @@ Public Class CEmailTemplateList
 
   Private ReadOnly Property IndexByIsHtml() As Dictionary(Of Boolean, CEmailTemplateList)
     Get
-      Dim source As CEmailTemplateList = Me
 
       If IsNothing(_indexByIsHtml) Then
         Dim relationship As New Dictionary(Of Boolean, CEmailTemplateList)
 
         Dim result As CEmailTemplateList = Nothing
 
-        For Each item As CEmailTemplate In source
+        For Each item As CEmailTemplate In Me
           If Not relationship.TryGetValue(item.TemplateIsHtml, result) Then
             result = New CEmailTemplateList
             relationship.Item(item.TemplateIsHtml) = result

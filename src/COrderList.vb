@@ -55,7 +55,6 @@ Public Class COrderList
         nameOrId = nameOrId.Trim.ToLower
 
         ' This is the list itself, not a copy. An empty term returns this same instance.
-        Dim thisList As COrderList = Me
 
         ' only search if term is provided, otherwise nothing would match (remember, we Return ThisList) because Null < everything
         If (Not String.IsNullOrEmpty(nameOrId)) Then
@@ -66,11 +65,11 @@ Public Class COrderList
 
         If (String.IsNullOrEmpty(nameOrId)) Then
             ' all items match (name/id was not specified)
-            Return thisList
+            Return Me
         Else
             Dim results As New COrderList
             ' only some items match the filter
-            For Each item As COrder In thisList
+            For Each item As COrder In Me
                 If (Me.Match(nameOrId, item)) Then
                     results.Add(item)
                 End If

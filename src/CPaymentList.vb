@@ -36,14 +36,13 @@ Partial Public Class CPaymentList
     nameOrId = nameOrId.Trim.ToLower()
     ' The empty case returns this same instance, not a copy, so changes to the result change this
     ' list.
-    Dim value As CPaymentList = Me
     If String.IsNullOrEmpty(nameOrId) Then
       ' Return the original unmodified list
-      Return value
+      Return Me
     Else
       ' Search the list and return matches
       Dim result As New CPaymentList
-      For Each obj As CPayment In value
+      For Each obj As CPayment In Me
         If Match(nameOrId, obj) Then
           result.Add(obj)
         End If
@@ -105,10 +104,9 @@ Partial Public Class CPaymentList
   Public Function Clone(ByVal target As CDataSrc, _
                         ByVal txOrNull As IDbTransaction) As CPaymentList
 
-    Dim self As CPaymentList = Me
 
-    Dim targetList As New CPaymentList(self.Count)
-    For Each obj As CPayment In self
+    Dim targetList As New CPaymentList(Me.Count)
+    For Each obj As CPayment In Me
       targetList.Add(obj.Clone(target, txOrNull))
     Next
     Return targetList
@@ -147,14 +145,13 @@ Partial Public Class CPaymentList
 
 
   Protected Sub ExportToCsv(ByVal sw As StreamWriter)
-    Dim self As CPaymentList = Me
 
     ' Header order must match the value order below, column for column.
     Dim headers() As String = {"PaymentId", "PaymentOrderId", "PaymentCode", "PaymentIsOk", "PaymentTransaction", "PaymentAmountSgd", "PaymentCreated"}
     CDataSrc.ExportToCsv(headers, sw)
 
     Dim values() As Object
-    For Each obj As CPayment In self
+    For Each obj As CPayment In Me
       values = New Object() {obj.PaymentId, obj.PaymentOrderId, obj.PaymentCode, obj.PaymentIsOk, obj.PaymentTransaction, obj.PaymentAmountSgd, obj.PaymentCreated}
       CDataSrc.ExportToCsv(values, sw)
     Next

@@ -16,9 +16,8 @@ System.CLSCompliant(True) > _
 Public Class CProductTypeList
   Inherits List(Of CProductType)
   Public Function HavingProducts() As CProductTypeList
-    Dim this As CProductTypeList = Me
     Dim list As New CProductTypeList(Me.Count)
-    For Each item As CProductType In this
+    For Each item As CProductType In Me
       If (item.Products.Count > 0) Then
         list.Add(item)
       End If
@@ -31,10 +30,9 @@ Public Class CProductTypeList
   ''' </summary>
   Public ReadOnly Property Names() As List(Of String)
     Get
-      Dim this As CProductTypeList = Me
       If IsNothing(m_names) Then
-        Dim result As New List(Of String)(this.Count)
-        For Each obj As CProductType In this
+        Dim result As New List(Of String)(Me.Count)
+        For Each obj As CProductType In Me
           result.Add(obj.Plural)
         Next
         m_names = result
@@ -51,13 +49,12 @@ Public Class CProductTypeList
       nameOrId = String.Empty
     End If
     nameOrId = nameOrId.Trim.ToLower
-    Dim _self As CProductTypeList = Me
     ' Blank or Nothing input returns this same list, not a copy.
     If String.IsNullOrEmpty(nameOrId) Then
-      Return _self
+      Return Me
     End If
     Dim searchResult As New CProductTypeList
-    For Each _obj As CProductType In _self
+    For Each _obj As CProductType In Me
       If Match(nameOrId, _obj) Then
         searchResult.Add(_obj)
       End If
@@ -98,8 +95,7 @@ Public Class CProductTypeList
     End If
   End Function
   Public Function Clone(ByVal target As CDataSrc, ByVal txOrNull As IDbTransaction) As CProductTypeList
-    Dim this As CProductTypeList = Me
-    Dim result As New CProductTypeList(this.Count)
+    Dim result As New CProductTypeList(Me.Count)
     For Each obj As CProductType In Me
       result.Add(obj.Clone(target, txOrNull))
     Next
@@ -124,12 +120,11 @@ Public Class CProductTypeList
     End Using
   End Sub
   Protected Sub ExportToCsv(ByVal sw As StreamWriter)
-    Dim this As CProductTypeList = Me
     Dim headerRow As String() = _
      {"TypeId", _
       "TypeName"}
     CDataSrc.ExportToCsv(headerRow, sw)
-    For Each obj As CProductType In this
+    For Each obj As CProductType In Me
       Dim row As Object() = _
        {obj.TypeId, _
         obj.TypeName}
@@ -222,14 +217,12 @@ Public Class CProductTypeList
     dataSrc.BulkDelete(Me)
   End Sub
   Public Sub SaveAll(ByVal txOrNull As IDbTransaction)
-    Dim this As CProductTypeList = Me
-    For Each _obj As CProductType In this
+    For Each _obj As CProductType In Me
       _obj.Save(txOrNull)
     Next
   End Sub
   Public Sub DeleteAll(ByVal txOrNull As IDbTransaction)
-    Dim this As CProductTypeList = Me
-    For Each _obj As CProductType In this
+    For Each _obj As CProductType In Me
       _obj.Delete(txOrNull)
     Next
   End Sub
@@ -253,10 +246,9 @@ Public Class CProductTypeList
   ''' </summary>
   Public ReadOnly Property Ids() As List(Of Byte)
     Get
-      Dim this As CProductTypeList = Me
       If m_ids Is Nothing Then
-        Dim result As New List(Of Byte)(this.Count)
-        For Each obj As CProductType In this
+        Dim result As New List(Of Byte)(Me.Count)
+        For Each obj As CProductType In Me
           result.Add(obj.TypeId)
         Next
         m_ids = result
@@ -336,15 +328,14 @@ Public Class CProductTypeList
   ''' </summary>
   Private ReadOnly Property Index() As Dictionary(Of Byte, CProductType)
     Get
-      Dim this As CProductTypeList = Me
       If Not IsNothing(_index) Then
-        If (_index.Count = this.Count) Then
+        If (_index.Count = Me.Count) Then
           Return _index
         End If
       End If
       ' Filled before it is stored, so a reader on another thread never sees a part-built index.
-      Dim result As New Dictionary(Of Byte, CProductType)(this.Count)
-      For Each obj As CProductType In this
+      Dim result As New Dictionary(Of Byte, CProductType)(Me.Count)
+      For Each obj As CProductType In Me
         result(obj.TypeId) = obj
       Next
       _index = result
@@ -370,11 +361,10 @@ Public Class CProductTypeList
   ''' </summary>
   Private ReadOnly Property IndexByIsSet() As Dictionary(Of Boolean, CProductTypeList)
     Get
-      Dim this As CProductTypeList = Me
       If IsNothing(_indexByIsSet) Then
         Dim _new_indexByIsSet As New Dictionary(Of Boolean, CProductTypeList)
         Dim list As CProductTypeList = Nothing
-        For Each obj As CProductType In this
+        For Each obj As CProductType In Me
           If Not _new_indexByIsSet.TryGetValue(obj.TypeIsSet, list) Then
             list = New CProductTypeList()
             _new_indexByIsSet.Add(obj.TypeIsSet, list)

@@ -28,19 +28,18 @@ Public Class CReminderList
         'ToLower
         nameOrId = nameOrId.ToLower()
 
-        Dim objList As CReminderList = Me
         If Not String.IsNullOrEmpty(nameOrId) Then
         End If
 
         'No Search Conditions? Return all
         If (String.IsNullOrEmpty(nameOrId)) Then
             ' Blank or null input returns this same list instance, not a copy.
-            Return objList
+            Return Me
         End If
 
         'Search by Previous Conditions
         Dim result As CReminderList = New CReminderList
-        For Each obj As CReminder In objList
+        For Each obj As CReminder In Me
             If Match(nameOrId, obj) Then
                 result.Add(obj)
             End If
@@ -90,9 +89,8 @@ Public Class CReminderList
     End Function
 
     Public Function Clone(ByVal target As CDataSrc, ByVal txOrNull As IDbTransaction) As CReminderList
-        Dim objList As CReminderList = Me
         Dim lstResult As CReminderList = New CReminderList(Me.Count)
-        For Each obj As CReminder In objList
+        For Each obj As CReminder In Me
             lstResult.Add(obj.Clone(target, txOrNull))
         Next
         Return lstResult
@@ -123,10 +121,9 @@ Public Class CReminderList
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As StreamWriter)
-        Dim objList As CReminderList = Me
         Dim arrHeader() As String = New String() {"ReminderId", "ReminderOrderId", "ReminderMessageHtmlGz", "ReminderCreated"}
         CDataSrc.ExportToCsv(arrHeader, sw)
-        For Each obj As CReminder In objList
+        For Each obj As CReminder In Me
             ' Field order must match the header array above.
             Dim arrFields() As Object = New Object() {obj.ReminderId, obj.ReminderOrderId, obj.ReminderMessageHtmlGz, obj.ReminderCreated}
             CDataSrc.ExportToCsv(arrFields, sw)
@@ -139,8 +136,7 @@ Public Class CReminderList
 
     Public WriteOnly Property Order() As COrder
         Set(ByVal value As COrder)
-            Dim objList As CReminderList = Me
-            For Each obj As CReminder In objList
+            For Each obj As CReminder In Me
                 ' Sets the same parent on every record. An empty list changes nothing.
                 obj.Order = value
             Next
@@ -267,15 +263,13 @@ Public Class CReminderList
     ''' Saves run one by one in the caller's transaction. Committing is left to the caller.
     ''' </summary>
     Public Sub SaveAll(ByVal txOrNull As IDbTransaction)
-        Dim objList As CReminderList = Me
-        For Each obj As CReminder In objList
+        For Each obj As CReminder In Me
             obj.Save(txOrNull)
         Next
     End Sub
 
     Public Sub DeleteAll(ByVal txOrNull As IDbTransaction)
-        Dim objList As CReminderList = Me
-        For Each obj As CReminder In objList
+        For Each obj As CReminder In Me
             obj.Delete(txOrNull)
         Next
     End Sub
@@ -307,10 +301,9 @@ Public Class CReminderList
         Get
             ' Built on first read and returned as is until Add or Remove.
             If m_ids Is Nothing Then
-                Dim objList As CReminderList = Me
                 Dim lstResult As System.Collections.Generic.List(Of Integer) _
                  = New System.Collections.Generic.List(Of Integer)(Count)
-                For Each obj As CReminder In objList
+                For Each obj As CReminder In Me
                     lstResult.Add(obj.ReminderId)
                 Next
                 m_ids = lstResult
@@ -402,8 +395,7 @@ Public Class CReminderList
             If Not IsNothing(_index) AndAlso _index.Count = Me.Count Then Return _index
             ' Filled before it is stored, so a reader on another thread never sees a part-built index.
             Dim result As New Dictionary(Of Integer, CReminder)(Me.Count)
-            Dim objList As CReminderList = Me
-            For Each obj As CReminder In objList
+            For Each obj As CReminder In Me
                 ' When ids repeat, the record that comes later in the list wins.
                 result(obj.ReminderId) = obj
             Next

@@ -18,16 +18,15 @@ Public Class CSettingList
 		If IsNothing(nameOrId) Then nameOrId = String.Empty
 		nameOrId = nameOrId.Trim.ToLower
 
-		Dim list As CSettingList = Me
 		If Not String.IsNullOrEmpty(nameOrId) Then
 		End If
 
 		If String.IsNullOrEmpty(nameOrId) Then
-			Return list
+			Return Me
 		Else
 			Dim newList As New CSettingList
 
-			For Each o As CSetting In list
+			For Each o As CSetting In Me
 				If Match(nameOrId, o) Then
 					newList.Add(o)
 				End If
@@ -73,9 +72,8 @@ Public Class CSettingList
 		End If
 	End Function
 	Public Overloads Function Clone(ByVal target As CDataSrc, ByVal txOrNull As IDbTransaction) As CSettingList
-		Dim list As CSettingList = Me
-		Dim res As New CSettingList(list.Count)
-		For Each obj As CSetting In list
+		Dim res As New CSettingList(Me.Count)
+		For Each obj As CSetting In Me
 			res.Add(obj.Clone(target, txOrNull))
 		Next
 		Return res
@@ -102,7 +100,6 @@ Public Class CSettingList
 		End Using
 	End Sub
 	Protected Sub ExportToCsv(ByVal sw As System.IO.StreamWriter)
-		Dim list As CSettingList = Me
 		Dim row As Object()
 		Dim fields() As String = {"SettingId", _
 															"SettingInteger", _
@@ -110,7 +107,7 @@ Public Class CSettingList
 														 }
 		' Header row first, then one row per item in list order.
 		CDataSrc.ExportToCsv(fields, sw)
-		For Each obj As CSetting In list
+		For Each obj As CSetting In Me
 			row = New Object() {obj.SettingId, _
 						 obj.SettingInteger, _
 						 obj.SettingString _
@@ -208,14 +205,12 @@ Public Class CSettingList
       dataSrc.BulkDelete(Me)
     End Sub
   Public Sub SaveAll(ByVal txOrNull As System.Data.IDbTransaction)
-    Dim list As CSettingList = Me
-    For Each obj As CSetting In list
+    For Each obj As CSetting In Me
       obj.Save(txOrNull)
     Next
   End Sub
     Public Sub DeleteAll(ByVal txOrNull As System.Data.IDbTransaction)
-      Dim list As CSettingList = Me
-      For Each obj As CSetting In list
+      For Each obj As CSetting In Me
         obj.Delete(txOrNull)
       Next
     End Sub
@@ -241,10 +236,9 @@ Public Class CSettingList
 	''' </summary>
 	Public ReadOnly Property Ids() As List(Of Integer)
 		Get
-			Dim list As CSettingList = Me
 			If m_ids Is Nothing Then
 				Dim res As New List(Of Integer)(Me.Count)
-				For Each it As CSetting In list
+				For Each it As CSetting In Me
 					res.Add(it.SettingId)
 				Next
 				m_ids = res
@@ -380,15 +374,14 @@ Public Class CSettingList
 	''' </summary>
 	Private ReadOnly Property Index() As System.Collections.Generic.Dictionary(Of Integer, CSetting)
 		Get
-			Dim list As CSettingList = Me
 			If Not IsNothing(_index) Then
-				If _index.Count = list.Count Then
+				If _index.Count = Me.Count Then
 					Return _index
 				End If
 			End If
 			' Filled before it is stored, so a reader on another thread never sees a part-built index.
-			Dim result As New System.Collections.Generic.Dictionary(Of Integer, CSetting)(list.Count)
-			For Each obj As CSetting In list
+			Dim result As New System.Collections.Generic.Dictionary(Of Integer, CSetting)(Me.Count)
+			For Each obj As CSetting In Me
 				result(obj.SettingId) = obj
 			Next
 			_index = result
@@ -418,11 +411,10 @@ Public Class CSettingList
 	''' </summary>
 	Private ReadOnly Property IndexByTypeId() As System.Collections.Generic.Dictionary(Of Byte, CSettingList)
 		Get
-			Dim list As CSettingList = Me
 			If IsNothing(_indexByTypeId) Then
 				Dim index As New System.Collections.Generic.Dictionary(Of Byte, CSettingList)
 				Dim listOrNull As CSettingList = Nothing
-				For Each obj As CSetting In list
+				For Each obj As CSetting In Me
 					If Not index.TryGetValue(obj.SettingTypeId, listOrNull) Then
 						listOrNull = New CSettingList
 						index(obj.SettingTypeId) = listOrNull

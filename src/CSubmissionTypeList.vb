@@ -14,14 +14,13 @@ Public Class CSubmissionTypeList
 
         nameOrId = nameOrId.Trim.ToLower
 
-        Dim list As CSubmissionTypeList = Me
 
         ' An empty search returns this list itself, not a filtered copy.
-        If String.IsNullOrEmpty(nameOrId) Then Return list
+        If String.IsNullOrEmpty(nameOrId) Then Return Me
 
         Dim returnList As New CSubmissionTypeList
 
-        For Each item As CSubmissionType In list
+        For Each item As CSubmissionType In Me
             ' The match is a case-insensitive substring test on the name only. An item whose
             ' name is Nothing never matches.
             If Match(nameOrId, item) Then returnList.Add(item)
@@ -69,9 +68,8 @@ Public Class CSubmissionTypeList
     ''' and items already cloned stay unless the transaction is rolled back.
     ''' </summary>
     Public Function Clone(ByVal target As Framework.CDataSrc, ByVal txOrNull As IDbTransaction) As CSubmissionTypeList
-        Dim list As CSubmissionTypeList = Me
-        Dim newList As New CSubmissionTypeList(list.Count)
-        For Each item As CSubmissionType In list
+        Dim newList As New CSubmissionTypeList(Me.Count)
+        For Each item As CSubmissionType In Me
             newList.Add(item.Clone(target, txOrNull))
         Next
         Return newList
@@ -105,11 +103,10 @@ Public Class CSubmissionTypeList
     End Sub
 
     Protected Sub ExportToCsv(ByVal sw As System.IO.StreamWriter)
-        Dim list As CSubmissionTypeList = Me
         ' The column order must match the value order in the detail array.
         Dim columns As String() = {"SubmissionTypeId", "SubmissionTypeName"}
         Framework.CDataSrc.ExportToCsv(columns, sw)
-        For Each thisSubmissionType As CSubmissionType In list
+        For Each thisSubmissionType As CSubmissionType In Me
             Dim detail As Object() = {thisSubmissionType.SubmissionTypeId, thisSubmissionType.SubmissionTypeName}
             Framework.CDataSrc.ExportToCsv(detail, sw)
         Next
@@ -275,9 +272,8 @@ Public Class CSubmissionTypeList
     Public ReadOnly Property Ids() As List(Of Byte)
         Get
             If m_ids Is Nothing Then
-                Dim list As CSubmissionTypeList = Me
-                Dim idList As New List(Of Byte)(list.Count)
-                For Each item As CSubmissionType In list
+                Dim idList As New List(Of Byte)(Me.Count)
+                For Each item As CSubmissionType In Me
                     idList.Add(item.SubmissionTypeId)
                 Next
                 m_ids = idList
@@ -358,8 +354,7 @@ Public Class CSubmissionTypeList
             End If
             ' Filled before it is stored, so a reader on another thread never sees a part-built index.
             Dim result As New Dictionary(Of Byte, CSubmissionType)(Me.Count)
-            Dim list As CSubmissionTypeList = Me
-            For Each item As CSubmissionType In list
+            For Each item As CSubmissionType In Me
                 result.Item(item.SubmissionTypeId) = item
             Next
             _index = result
@@ -393,8 +388,7 @@ Public Class CSubmissionTypeList
             If IsNothing(_indexByAllowUpload) Then
                 Dim index As New Dictionary(Of Boolean, CSubmissionTypeList)
                 Dim listOrNull As CSubmissionTypeList = Nothing
-                Dim list As CSubmissionTypeList = Me
-                For Each item As CSubmissionType In list
+                For Each item As CSubmissionType In Me
                     If Not index.TryGetValue(item.SubmissionTypeAllowUpload, listOrNull) Then
                         listOrNull = New CSubmissionTypeList
                         index.Item(item.SubmissionTypeAllowUpload) = listOrNull

@@ -20,9 +20,8 @@ Imports System.IO
   ''' Uses the cached product links of each topic, so no database query is made per topic.
   ''' </summary>
   Public Function HavingProducts() As CTopicList
-    Dim list As CTopicList = Me
-    Dim result As New CTopicList(list.Count)
-    For Each obj As CTopic In list
+    Dim result As New CTopicList(Me.Count)
+    For Each obj As CTopic In Me
       If obj.Products.Count > 0 Then result.Add(obj)
     Next
     Return result
@@ -35,11 +34,10 @@ Imports System.IO
   ''' <summary>A non-unique set of objs</summary>
   Public ReadOnly Property Names() As List(Of String)
     Get
-      Dim list As CTopicList = Me
       ' Built on first read, and again after Add or Remove.
       If IsNothing(m_names) Then
-        Dim result As New List(Of String)(list.Count)
-        For Each obj As CTopic In list
+        Dim result As New List(Of String)(Me.Count)
+        For Each obj As CTopic In Me
           result.Add(obj.TopicName)
         Next
         m_names = result
@@ -55,13 +53,12 @@ Imports System.IO
   Public Function Search(ByVal nameOrId As String) As CTopicList
     If IsNothing(nameOrId) Then nameOrId = String.Empty
     nameOrId = nameOrId.Trim.ToLower
-    Dim list As CTopicList = Me
 
     ' An empty or blank search returns this same list, not a copy.
-    If String.IsNullOrEmpty(nameOrId) Then Return list
+    If String.IsNullOrEmpty(nameOrId) Then Return Me
 
     Dim result As New CTopicList
-    For Each obj As CTopic In list
+    For Each obj As CTopic In Me
       If Match(nameOrId, obj) Then
         result.Add(obj)
         Continue For
@@ -106,9 +103,8 @@ Imports System.IO
   End Function
 
   Public Function Clone(ByVal target As CDataSrc, ByVal txOrNull As System.Data.IDbTransaction) As CTopicList
-    Dim list As CTopicList = Me
-    Dim result As New CTopicList(list.Count)
-    For Each obj As CTopic In list
+    Dim result As New CTopicList(Me.Count)
+    For Each obj As CTopic In Me
       result.Add(obj.Clone(target, txOrNull))
     Next
     Return result
@@ -138,10 +134,9 @@ Imports System.IO
   End Sub
 
   Protected Sub ExportToCsv(ByVal sw As StreamWriter)
-    Dim list As CTopicList = Me
     Dim colNames() As String = New String() {"TopicId", "TopicName"}
     CDataSrc.ExportToCsv(colNames, sw)
-    For Each obj As CTopic In list
+    For Each obj As CTopic In Me
       Dim colValues As Object() = New Object() {obj.TopicId, obj.TopicName}
       CDataSrc.ExportToCsv(colValues, sw)
     Next
@@ -262,15 +257,13 @@ Imports System.IO
   End Sub
 
   Public Sub SaveAll(ByVal txOrNull As IDbTransaction)
-    Dim list As CTopicList = Me
-    For Each obj As CTopic In list
+    For Each obj As CTopic In Me
       obj.Save(txOrNull)
     Next
   End Sub
 
   Public Sub DeleteAll(ByVal txOrNull As IDbTransaction)
-    Dim list As CTopicList = Me
-    For Each obj As CTopic In list
+    For Each obj As CTopic In Me
       obj.Delete(txOrNull)
     Next
   End Sub
@@ -300,11 +293,10 @@ Imports System.IO
 
   Public ReadOnly Property Ids() As List(Of Int32)
     Get
-      Dim list As CTopicList = Me
       ' Cached on first read like Names, until Add or Remove.
       If m_ids Is Nothing Then
-        Dim result As New List(Of Int32)(list.Count)
-        For Each obj As CTopic In list
+        Dim result As New List(Of Int32)(Me.Count)
+        For Each obj As CTopic In Me
           result.Add(obj.TopicId)
         Next
         m_ids = result
@@ -379,14 +371,13 @@ Imports System.IO
 
   Private ReadOnly Property Index() As Dictionary(Of Int32, CTopic)
     Get
-      Dim list As CTopicList = Me
       ' The index is trusted only while its entry count equals the list count. With duplicate
       ' TopicIds the counts differ, so it is rebuilt on every lookup and the last duplicate wins.
       If Not IsNothing(_index) AndAlso _index.Count = Me.Count Then Return _index
 
       ' Filled before it is stored, so a reader on another thread never sees a part-built index.
-      Dim result As New Dictionary(Of Int32, CTopic)(list.Count)
-      For Each obj As CTopic In list
+      Dim result As New Dictionary(Of Int32, CTopic)(Me.Count)
+      For Each obj As CTopic In Me
         result(obj.TopicId) = obj
       Next
       _index = result

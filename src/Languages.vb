@@ -776,14 +776,13 @@ Public Class CLanguageList
 		' example, " ENG " matches a LanguageName of "English".
 		nameOrId = nameOrId.Trim().ToLower()
 
-		Dim l_list As CLanguageList = Me
 
 		' An empty, whitespace-only or Nothing argument returns this same list, not a copy.
 		If String.IsNullOrEmpty(nameOrId) Then
-			Return l_list
+			Return Me
 		Else
 			Dim l_return As New CLanguageList
-			For Each obj As CLanguage In l_list
+			For Each obj As CLanguage In Me
 				If Match(nameOrId, obj) Then
 					l_return.Add(obj)
 				End If
